@@ -1,0 +1,44 @@
+Imports System.Windows
+
+Namespace Models.Localization
+    Friend Module LocalizedResource
+        Public Function Lookup(key As String) As String
+            ' A null or empty key gives an empty string, not the key.
+            If String.IsNullOrEmpty(key) Then Return String.Empty
+
+            Try
+                'Copied from https://learn.microsoft.com/en-us/dotnet/framework/wpf/app-development/how-to-find-a-resource-in-a-xaml-file
+                Dim app As System.Windows.Application = System.Windows.Application.Current
+                If app IsNot Nothing Then
+                    If app.Resources IsNot Nothing Then
+                        Dim res As Object = app.TryFindResource(key)
+                        If res IsNot Nothing Then
+                            Return Convert.ToString(res)
+                        End If
+                    End If
+                End If
+            Catch
+            End Try
+
+            ' Without a WPF Application, without a matching resource, or after a failed lookup,
+            ' the key itself is returned as the visible text.
+            Return key
+        End Function
+
+        Public Function LookupFormat(key As String, fallbackFormat As String, ParamArray args() As Object) As String
+            Dim template As String = Lookup(key)
+            ' A result equal to the key means not found, so the caller's fallback is used instead.
+            If String.IsNullOrEmpty(template) OrElse String.Equals(template, key, StringComparison.Ordinal) Then
+                template = fallbackFormat
+            End If
+
+            Try
+                Return String.Format(template, args)
+            Catch
+                ' If args do not fit the template, fallbackFormat is returned as is, with
+                ' placeholders unfilled.
+                Return fallbackFormat
+            End Try
+        End Function
+    End Module
+End Namespace

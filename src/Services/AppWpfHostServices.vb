@@ -1,0 +1,509 @@
+Imports System.ComponentModel
+Imports System.IO
+Imports System.Windows
+Imports System.Windows.Input
+Imports System.Windows.Threading
+Imports System.Runtime.InteropServices
+Imports LaserConverter.ViewModel
+Imports LaserConverter.Services
+Imports LaserConverter.View
+
+Namespace Services
+''' <summary>
+''' Builds the WinForms UI bridges. These map service callbacks onto view model properties and
+''' message boxes marshalled to the WPF window's dispatcher.
+''' </summary>
+Public NotInheritable Class AppWpfHostServices
+    Public ReadOnly Core As AppCoreServices
+    Public ReadOnly ExitService As IExitService
+
+    Public ReadOnly ViewModel As AppWindowView
+    Public ReadOnly ProbeStatusBlinker As IProbeStatusBlinker
+    Public ReadOnly Window As Window
+    Public ReadOnly ConversionUiBridge As IConversionUiBridge
+
+    Public ReadOnly ConversionService As IConversionService
+    Public ReadOnly PcdmisCreationService As IPcdmisCreationService
+    Public ReadOnly PartProgramSourceLoader As IPartProgramSourceLoader
+    Public ReadOnly PartProgramDestinationLoader As IPartProgramDestinationLoader
+    Public ReadOnly PcdmisOpenService As IPcdmisOpenService
+    Public ReadOnly PartProgramOpenService As IPartProgramOpenService
+
+    Public ReadOnly AppCommands As IAppCommands
+
+    ' ==============================================================================================================
+    ' WINFORMS / UI BRIDGE FACTORY METHODS
+    ' ==============================================================================================================
+
+    Private Function BuildCreationUiBridge() As IPcdmisCreationUiBridge
+        Return New WinFormsPcdmisCreationUiBridge(
+            getSelectedVersionName:=Function() GetSelectedPcdVersionName(),
+            isVersionSelectorVisible:=Function() ViewModel.IsPCDVersionSelectorVisible,
+            hideVersionSelector:=Sub() ViewModel.IsPCDVersionSelectorVisible = False,
+            showVersionSelector:=Sub() ViewModel.IsPCDVersionSelectorVisible = True,
+            showVersionTooOld:=Sub()
+                                   ShowMessage(
+                                       "The minimum PC-DMIS version needed for the converter is 2013 MR1. Please use this version or newer!!",
+                                       Window.Title, MessageBoxImage.Warning)
+                               End Sub,
+            confirmOpenProgramBeforeCreation:=Function() As Boolean
+                                                  ' Only OK continues. Cancel or closing the box
+                                                  ' returns False.
+                                                  Return ShowMessage(
+                                                      "There can't be a program opened in PC●DMIS to start " &
+                                                      "conversion." & vbCrLf &
+                                                      "Please close all open programs NOW, before clicking OK " &
+                                                      "in this dialog.     ",
+                                                      Window.Title, MessageBoxImage.Warning,
+                                                      MessageBoxButton.OKCancel) = MessageBoxResult.OK
+                                              End Function
+        )
+    End Function
+
+    Private Function BuildSourceLoaderUiBridge() As IPartProgramSourceLoaderUiBridge
+        Return New WinFormsPartProgramSourceLoaderUiBridge(
+            confirmOpenPartProgramBeforeSourceOpen:=Function() As Boolean
+                                                        ShowMessage(
+                                                            "There can't be part programs opened in " &
+                                                            "PC●DMIS to start conversion process. Please " &
+                                                            "close all open programs NOW, before clicking " &
+                                                            "OK in this dialog.",
+                                                            Window.Title, MessageBoxImage.Warning,
+                                                            MessageBoxButton.OKCancel)
+                                                        Return True
+                                                    End Function,
+            setProbeArmSelectionStatus:=Sub(dualArm As Boolean)
+                                            ' Arm 1 is always selectable. Arm 2 is selectable only
+                                            ' on a dual-arm machine, and otherwise it is marked
+                                            ' NotApplicable so it is not awaited.
+                                            ViewModel.IsProbeArm1Enabled = True
+                                            ViewModel.IsProbeArm2Enabled = dualArm
+                                            ViewModel.ProbeArm1Status =
+                                                ProbeSelectionStatus.PendingSelection
+                                            ViewModel.ProbeArm2Status =
+                                                If(dualArm, ProbeSelectionStatus.PendingSelection,
+                                                   ProbeSelectionStatus.NotApplicable)
+                                            ' Blink until the user makes a selection.
+                                            ProbeStatusBlinker.Start(ProbeBlinkTarget.Arm1)
+                                            If dualArm Then _
+                                                ProbeStatusBlinker.Start(ProbeBlinkTarget.Arm2)
+                                            ' An undefined scan conversion type (-1) still has to be
+                                            ' selected; any other value counts as already selected.
+                                            If ScanConversionType = -1 Then
+                                                ViewModel.ScanConversionTypeStatus =
+                                                    ProbeSelectionStatus.PendingSelection
+                                                ProbeStatusBlinker.Start(
+                                                    ProbeBlinkTarget.ScanConversionType)
+                                            Else
+                                                ViewModel.ScanConversionTypeStatus =
+                                                    ProbeSelectionStatus.Selected
+                                                ' A conversion type that is already selected must
+                                                ' not keep blinking from an earlier prompt.
+                                                ProbeStatusBlinker.Stop(
+                                                    ProbeBlinkTarget.ScanConversionType)
+                                            End If
+                                        End Sub,
+            setPcdmisVisible:=Sub(checked As Boolean)
+                                  ViewModel.IsPCDMISVisible = checked
+                              End Sub,
+            initializeProbesIfNeeded:=Sub()
+                                          ' Probes load only while the arm 1 list is empty. If
+                                          ' loading fails or the path is empty, the list stays
+                                          ' empty and the next call tries again.
+                                          If ViewModel.ProbeFilesArm1.Count = 0 Then
+                                              Try
+                                                  ' Version, language and probe path each have their
+                                                  ' own Try, so a failure in one step does not skip
+                                                  ' the next. Failures are not reported.
+                                                  DeterminePCDMISVersion()
+                                              Catch
+                                              End Try
+
+                                              Try
+                                                  DeterminePCDMISLanguage()
+                                              Catch
+                                              End Try
+
+                                              Try
+                                                  Dim path As String =
+                                                          Core.ProbeCatalog.GetProbefilesPath _
+                                                          (PcdmisVersion)
+                                                  ' The path is stored even when empty, replacing any
+                                                  ' earlier value.
+                                                  strProbefilesPath = path
+
+                                                  If Not String.IsNullOrEmpty(path) Then _
+                                                      Core.ProbeCatalog.LoadInto(ViewModel, path)
+                                              Catch
+                                              End Try
+                                          End If
+                                      End Sub,
+            refreshGateForCurrentSelection:=Sub()
+                                                ' Each selection change re-evaluates whether opening
+                                                ' the laser program is allowed and which status
+                                                ' indicators blink.
+                                                OpenLaserGate.Refresh _
+                                                    (ViewModel, ProbeStatusBlinker)
+                                            End Sub
+        )
+    End Function
+
+    Private Function BuildDestinationLoaderUiBridge() _
+        As IPartProgramDestinationLoaderUiBridge
+        Return New WinFormsPartProgramDestinationLoaderUiBridge(
+            resetPartialConversionToFullMode:=Sub()
+                                                  ViewModel.IsPartialConversionEnabled = False
+                                              End Sub,
+            showDestinationFileExists:=Sub(fileName As String)
+                                           ShowMessage(
+                                               " The partprogram " & fileName & " exists. " &
+                                               "Please DELETE it before continue.  ",
+                                               Window.Title, MessageBoxImage.Warning)
+                                       End Sub,
+            setPcdmisVisible:=Sub(checked As Boolean)
+                                  ViewModel.IsPCDMISVisible = checked
+                              End Sub,
+            startGlobalConversionType1Comments:=Async Sub()
+                                                        ' Async Sub returns no task, so the caller cannot
+                                                        ' await it or see its exceptions, and an exception
+                                                        ' thrown past this point would surface on the UI
+                                                        ' synchronization context. Every failure is caught
+                                                        ' here and shown as a warning captioned with the
+                                                        ' writer's name.
+                                                        Try
+                                                            Await _
+                                                                Core.ConversionTypeCommentWriter _
+                                                                .WriteType1Async()
+                                                        Catch ex As Exception
+                                                            ShowMessage _
+                                                                (ex.Message,
+                                                                 "GlobalConversionType1_Comments",
+                                                                 MessageBoxImage.Warning)
+                                                        End Try
+                                                    End Sub,
+            startGlobalConversionType2Comments:=Async Sub()
+                                                        ' Same pattern as the type 1 writer: errors must be
+                                                        ' caught inside the Async Sub because nothing
+                                                        ' upstream observes them.
+                                                        Try
+                                                            Await _
+                                                                Core.ConversionTypeCommentWriter _
+                                                                .WriteType2Async()
+                                                        Catch ex As Exception
+                                                            ShowMessage _
+                                                                (ex.Message,
+                                                                 "GlobalConversionType2_Comments",
+                                                                 MessageBoxImage.Warning)
+                                                        End Try
+                                                    End Sub,
+            startBlinkScanConversionType:=Sub()
+                                              ProbeStatusBlinker.Start(
+                                                  ProbeBlinkTarget.ScanConversionType)
+                                          End Sub,
+            showConversionTypeNotSupported:=Sub(header As String, message As String)
+                                                ShowMessage(
+                                                    message, header,
+                                                    MessageBoxImage.Warning)
+                                            End Sub,
+            handlePartialConversionMissingLabel:=Sub()
+                                                     ' If this change reaches ValidatePartialConversion,
+                                                     ' it only clears PartialConversion and shows no
+                                                     ' second message.
+                                                     ViewModel.IsPartialConversion = False
+
+                                                     ShowMessage(
+                                                         "Partial conversion not possible. Please" &
+                                                         " add the ""CONV_START"" label in the " &
+                                                         "source partprogram.",
+                                                         Window.Title,
+                                                         MessageBoxImage.Error)
+
+                                                     ' Re-enabling the laser step lets the user continue
+                                                     ' as a full conversion.
+                                                     ViewModel.IsOpenLaserEnabled = True
+                                                 End Sub
+        )
+    End Function
+
+    Private Function BuildPcdmisOpenUiBridge(
+            finalizeConversionHost As Action) _
+        As IPcdmisOpenUiBridge
+        Return New WinFormsPcdmisOpenUiBridge(
+            setBusyCursor:=Sub(busy As Boolean)
+                               ' This callback may run off the UI thread, and Mouse.OverrideCursor
+                               ' has to be set on the dispatcher thread. Nothing overrides the
+                               ' cursor when busy is False, so element cursors apply again.
+                               Window.Dispatcher.Invoke _
+                                   (Sub()
+                                        Mouse.OverrideCursor =
+                                            If(busy, Cursors.AppStarting, Nothing)
+                                    End Sub)
+                           End Sub,
+            enableChoosePartprogramsMode:=Sub()
+                                              ' Returns the controls to the state for choosing a
+                                              ' source program: partial conversion off, tactile
+                                              ' open on, PC-DMIS open off and PC-DMIS shown.
+                                              ViewModel.IsPartialConversion = False
+                                              ViewModel.IsOpenTactileEnabled = True
+                                              ViewModel.IsOpenPCDMISEnabled = False
+                                              ViewModel.IsPCDMISVisibleCheckEnabled = True
+                                              ViewModel.IsPCDMISVisible = True
+                                          End Sub,
+            finalizeConversion:=finalizeConversionHost
+        )
+    End Function
+
+    Private Function BuildPartProgramOpenUiBridge() As IPartProgramOpenUiBridge
+        Return New WinFormsPartProgramOpenUiBridge(
+            browseForPartProgram:=Function() As String
+                                      Dim dialog = New Microsoft.Win32.OpenFileDialog With {
+                                          .Filter = "PC●DMIS Partprograms | *.prg",
+                                          .CheckFileExists = True
+                                      }
+
+                                      ' ShowDialog returns a Nullable Boolean, and both Cancel and
+                                      ' closing give False. Callers therefore receive an empty
+                                      ' string when the user chooses no file.
+                                      Return If(dialog.ShowDialog(Window).GetValueOrDefault(False),
+                                                 dialog.FileName, String.Empty)
+                                  End Function,
+            disableOpenTactile:=Sub()
+                                    ViewModel.IsOpenTactileEnabled = False
+                                End Sub,
+            showSourcePartprogramPath:=Sub(path As String)
+                                           ViewModel.SourcePartprogramPath = path
+                                       End Sub,
+            showLaserPartprogramPath:=Sub(path As String)
+                                          ViewModel.DestinationPartprogramPath = path
+                                      End Sub,
+            onCloudLabelSelectionCanceled:=Sub()
+                                               ViewModel.IsOpenLaserEnabled = False
+                                               ViewModel.IsOpenTactileEnabled = True
+                                               ' Restores the placeholder texts so the path boxes
+                                               ' show that nothing is chosen.
+                                               ViewModel.SourcePartprogramPath =
+                                                   "Origin Tactile partprogram"
+                                               ViewModel.DestinationPartprogramPath =
+                                                   "Destination laser partprogram"
+                                           End Sub,
+            enablePartialConversion:=Sub()
+                                         ViewModel.IsPartialConversionEnabled = True
+                                     End Sub,
+            disableCreateLaserPartprogram:=Sub()
+                                               ViewModel.IsOpenLaserEnabled = False
+                                           End Sub,
+            onCloudLabelSelectionSuccess:=Sub(canStart As Boolean)
+                                              ' The conversion type is locked once the CLOUD label
+                                              ' is accepted. Start becomes enabled only when
+                                              ' canStart is True, and it is never disabled here.
+                                              ViewModel.IsConversionTypeEnabled = False
+
+                                              If canStart Then _
+                                                  ViewModel.IsStartConversionEnabled = True
+                                          End Sub,
+            reEnableCreateLaserPartprogram:=Sub()
+                                                ' Re-enabling both controls lets the user redo the
+                                                ' laser program step and change the conversion type.
+                                                ViewModel.IsOpenLaserEnabled = True
+                                                ViewModel.IsConversionTypeEnabled = True
+                                            End Sub,
+            showMissingCloudLabelError:=Sub()
+                                            ShowMessage(
+                                                "I can't find the ""CLOUD"" label indicating " &
+                                                "the CLOUD position. Please add a label " &
+                                                "called ""CLOUD"" in the source partprogram " &
+                                                "before to start conversion. ",
+                                                Window.Title, MessageBoxImage.Warning)
+
+                                            ViewModel.IsPCDMISVisible = True
+                                        End Sub,
+            showConversionTypeNotSupported:=Sub(header As String, message As String)
+                                                ShowMessage(
+                                                    message, header, MessageBoxImage.Warning)
+                                            End Sub
+        )
+    End Function
+
+    Private Function GetSelectedPcdVersionName() As String
+        Dim versionsSource =
+                ViewModel.PCDVersionsObservableCollection
+        ' The null-conditional makes the index Nullable, so a missing SettingsView yields an empty
+        ' name instead of an exception.
+        Dim selectedIndex = ViewModel.SettingsView?.SelectedPCDVersionIndex
+        ' An out-of-range index or a Nothing entry gives an empty name. Example: with 3 versions,
+        ' index 3 returns "".
+        Return If(
+            versionsSource Is Nothing OrElse
+            Not selectedIndex.HasValue OrElse
+            selectedIndex.Value < 0 OrElse
+            selectedIndex.Value >= versionsSource.Count,
+            String.Empty,
+            If(versionsSource(selectedIndex.Value), String.Empty))
+    End Function
+
+    ' CV-2535: Partial conversion needs PC-DMIS 9.1 or a major version above 9.
+    Private Shared Function IsPartialConversionSupported() As Boolean
+        ' Inside major version 9 only minor 1 qualifies. 9.0 and 9.2 return False, while 10.0
+        ' returns True. Without a running PC-DMIS instance the answer is False.
+        If Procedures.PCDApp Is Nothing Then
+            Return False
+        ElseIf Procedures.PCDApp.MajorVersion = 9 AndAlso Procedures.PCDApp.MinorVersion = 1 Then
+            Return True
+        ElseIf Procedures.PCDApp.MajorVersion > 9 Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+
+    ''' <summary>
+    ''' This writes shared globals that the conversion reads. A Nothing view model, or neither mode
+    ''' selected, leaves them unchanged. If both modes are set, mode 1 wins because it is tested
+    ''' first.
+    ''' </summary>
+    Private Shared Sub ApplyConversionModeToGlobals(vm As AppWindowView)
+        If vm Is Nothing Then Return
+
+        If vm.IsConversionMode1 Then
+            ConvertMachineMotion = False
+            ConvertTools = False
+            CreateNewPointCloud = True
+            NewPointCloudName = "POINTCLOUD_1"
+            GlobalConversionType = 1
+
+            ' The destination path is replaced only when a mode-specific name exists; otherwise
+            ' the current path is kept.
+            If Not String.IsNullOrEmpty(LaserPPNameMode1) Then _
+                vm.DestinationPartprogramPath = LaserPPNameMode1
+
+        ElseIf vm.IsConversionMode2 Then
+            ConvertMachineMotion = True
+            ConvertTools = True
+            CreateNewPointCloud = False
+            NewPointCloudName = "POINTCLOUD_1"
+            GlobalConversionType = 2
+
+            If Not String.IsNullOrEmpty(LaserPPNameMode2) Then _
+                vm.DestinationPartprogramPath = LaserPPNameMode2
+
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' This never throws, and every failure yields an empty string. Unlike
+    ''' GetSelectedPcdVersionName, an invalid selection falls back to the first installed version
+    ''' instead of returning empty.
+    ''' </summary>
+    Private Shared Function TryGetRunningPcdmisVersionSuffix(vm As AppWindowView) _
+        As String
+        Try
+            If vm Is Nothing Then Return String.Empty
+            Dim versions =
+                    vm.InstalledPCDVersionList
+            If versions Is Nothing OrElse versions.Count = 0 Then Return _
+                String.Empty
+
+            Dim selectedIndex As Integer = -1
+            ' The inner Try also covers a Nothing SettingsView, which ends up as index -1.
+            Try
+                selectedIndex =
+                        vm.SettingsView.SelectedPCDVersionIndex
+            Catch
+                selectedIndex = -1
+            End Try
+
+            ' Example: with 3 installed versions, a selected index of 5 or -1 reads entry 0.
+            If selectedIndex < 0 OrElse selectedIndex >= versions.Count Then selectedIndex = 0
+
+            Return If(versions(selectedIndex).VersionNumber, String.Empty)
+        Catch
+            Return String.Empty
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Dispatcher.Invoke runs synchronously on the UI thread, so mbResult is set before it is
+    ''' returned, and any thread can call this. Passing Window as owner makes the box modal to the
+    ''' main window.
+    ''' </summary>
+    Private Function ShowMessage(
+            message As String, caption As String,
+            icon As MessageBoxImage,
+            Optional buttons As MessageBoxButton = MessageBoxButton.OK) _
+        As MessageBoxResult
+        Dim mbResult As MessageBoxResult
+
+        Window.Dispatcher.Invoke(Sub() _
+        mbResult =
+                MessageBox.Show(Window, message, caption, buttons, icon))
+
+        Return mbResult
+    End Function
+
+    Private _suppressPartialConversionValidation As Boolean
+
+    ' ==============================================================================================================
+    ' VALIDATE PARTIAL CONVERSION (Source PP must contain CONV_START label)
+    ' ==============================================================================================================
+    ''' <summary>
+    ''' Validates that a partial conversion can proceed. When IsPartialConversion is checked,
+    ''' the source partprogram must contain a "CONV_START" label. If it does not, the checkbox
+    ''' is automatically unchecked and a warning is shown to the user.
+    ''' </summary>
+    Private Sub ValidatePartialConversion()
+        ' Reentrancy guard: flipping IsPartialConversion below raises PropertyChanged
+        ' synchronously, which would re-enter this method and show the message a
+        ' second time.
+        If _suppressPartialConversionValidation Then Return
+
+        Try
+            ' When the box is unchecked, no label lookup is needed and the global flag simply
+            ' follows the checkbox.
+            If Not ViewModel.IsPartialConversion Then
+                PartialConversion = False
+                Return
+            End If
+
+            Dim partialConversionCMD As Object = Nothing
+
+            ' CMDs1 being Nothing and Item throwing on an unknown label are both treated as a
+            ' missing CONV_START label.
+            Try
+                If CMDs1 IsNot Nothing Then
+                    partialConversionCMD = CMDs1.Item("CONV_START")
+                End If
+            Catch
+                partialConversionCMD = Nothing
+            End Try
+
+            If partialConversionCMD IsNot Nothing Then
+                ' DirectCast throws if the looked-up item is not a PCDLRN.Command. The outer Catch
+                ' then only traces, so PartialConversion keeps its previous value.
+                LabelPartialCmd = DirectCast(partialConversionCMD, PCDLRN.Command)
+                PartialConversion = True
+            Else
+                ShowMessage("Partial conversion not possible. Please add the ""CONV_START""" &
+                            " label in the source partprogram.", Window.Title, MessageBoxImage.Error)
+
+                PartialConversion = False
+
+                _suppressPartialConversionValidation = True
+                Try
+                    ' Unchecking raises PropertyChanged, which re-enters this method and returns
+                    ' at the guard above instead of showing the error again.
+                    ViewModel.IsPartialConversion = False
+                Finally
+                    ' The flag is reset in Finally so that a throwing setter cannot leave
+                    ' validation switched off for the rest of the session.
+                    _suppressPartialConversionValidation = False
+                End Try
+            End If
+        Catch ex As Exception
+            ' Failures are only traced and never shown, so the checkbox can stay checked while
+            ' PartialConversion holds an older value.
+            Trace.WriteLine($"{NameOf(AppWpfHostServices)} - IsPartialConversion validation failed: {ex.Message}")
+        End Try
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace Services
+    Partial Public NotInheritable Class ConversionService
+    End Class
+End Namespace

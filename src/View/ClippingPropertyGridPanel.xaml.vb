@@ -1,0 +1,76 @@
+Imports System.ComponentModel
+Imports System.Reflection
+Imports System.Windows
+Imports System.Windows.Controls
+Imports Common.WpfCustomControlLib.SimplePropertyGrid
+Imports LaserConverter.Models.Localization
+Imports LaserConverter.Services
+
+Namespace View
+
+  ''' <summary>
+  ''' Interaction logic for ClippingPropertyGridPanel.xaml
+  ''' </summary>
+  Partial Public Class ClippingPropertyGridPanel
+    Inherits UserControl
+
+    Public Sub New()
+      InitializeComponent()
+      AddHandler Loaded, AddressOf OnLoaded
+      AddHandler Unloaded, AddressOf OnUnloaded
+    End Sub
+
+    ''' <summary>
+    ''' Subscribing on Loaded and unsubscribing on Unloaded keeps LanguageManager from holding on to
+    ''' this panel after it leaves the visual tree.
+    ''' </summary>
+    Private Sub OnLoaded(sender As Object, e As RoutedEventArgs)
+      ' Language change subscribers: refresh visible strings (section labels as well).
+      AddHandler LanguageManager.LanguageChanged, AddressOf OnLanguageChanged
+    End Sub
+    Private Sub OnUnloaded(sender As Object, e As RoutedEventArgs)
+      RemoveHandler LanguageManager.LanguageChanged, AddressOf OnLanguageChanged
+    End Sub
+
+    Private Sub OnLanguageChanged(sender As Object, shortName As String)
+      Dim grid As SimplePropertyGrid = PART_PropertyGrid
+      If grid Is Nothing Then
+        Exit Sub
+      End If
+
+      Dim t As Object = grid.SelectedObject
+      If t IsNot Nothing Then
+        ' The attribute caches are reset before the TypeDescriptor refresh, so the rebuilt
+        ' descriptors pick up category text in the new language.
+        ResetLocalizedCategoryCache(t)
+        TypeDescriptor.Refresh(t.GetType())
+        TypeDescriptor.Refresh(t)
+      End If
+
+      ' Runs even with no selected object, so the grid's own labels still follow the language.
+      SimplePropertyGrid.RefreshAllLocalization()
+      grid.Refresh()
+    End Sub
+    Private Shared Sub ResetLocalizedCategoryCache(target As Object)
+      If target Is Nothing Then
+        Exit Sub
+      End If
+
+      ' Errors here are swallowed: a failed reset keeps old category text but never blocks the
+      ' language switch.
+      Try
+        For Each property_info As PropertyInfo In target.GetType().GetProperties()
+          Dim attributes As Object() = property_info.GetCustomAttributes(GetType(LocalizedCategoryAttribute), True)
+          Dim index As Integer = 0
+          Do While index < attributes.Length
+            Dim category_attribute As LocalizedCategoryAttribute = TryCast(attributes(index), LocalizedCategoryAttribute)
+            category_attribute?.ResetLocalizationCache()
+            index += 1
+          Loop
+        Next
+      Catch
+      End Try
+    End Sub
+
+  End Class
+End Namespace
