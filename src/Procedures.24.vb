@@ -4,6 +4,10 @@ Imports Polylines2Pointcloud
 Imports System.Windows.Forms
 
 Partial Module Procedures
+    ''' <summary>The source curve and slot types that ConversionService hands to CasoSlots.</summary>
+    Public Const PC_CURVE As Integer = 618
+    Public Const PC_SLOT As Integer = 619
+
     Public Async Function CasoSlots() As Task
         If Cmd1.Type = PC_CURVE Then
             CMDs2.Add(PCDLRN.OBTYPE.PC_CURVE_DATASET, True)

@@ -12,6 +12,15 @@ Imports PcdmisSettings
 Imports System.Resources.ResourceManager
 
 Partial Module Procedures
+    ''' <summary>ScanConversionType 2: the scans are kept and surface points come from a new point cloud.</summary>
+    Public Enum SCANCONVERSION
+        CREATE_POINT_CLOUD = 2
+    End Enum
+
+    ''' <summary>GlobalConversionType 1: all the scans are placed on the top of the program.</summary>
+    Public Enum SCANNINGCONVERSION
+        KEEP_THE_SCANS_ON_TOP = 1
+    End Enum
 
 
 #Region "DEFAULT COMMANDS"

@@ -423,4 +423,17 @@ Partial Module Procedures
         End If
     End Sub
 
+    ''' <summary>
+    ''' Values go to PC-DMIS as text through CStr and come back through CDbl, both in the current
+    ''' culture, while PC-DMIS writes numbers with a decimal point. The point is made the decimal
+    ''' separator here, also for threads started later, such as the conversion's own thread.
+    ''' </summary>
+    Public Sub ChangeRegionalSettings()
+        Dim culture = CType(Globalization.CultureInfo.CurrentCulture.Clone(), Globalization.CultureInfo)
+        culture.NumberFormat.NumberDecimalSeparator = "."
+        culture.NumberFormat.NumberGroupSeparator = ","
+        Threading.Thread.CurrentThread.CurrentCulture = culture
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = culture
+    End Sub
+
 End Module

@@ -9,6 +9,8 @@ Namespace Services
             Clear = 0           ' No Laser-PC.DMIS process detected
             ClearedOrphan = 1   ' Process was killed
             Blocked = 2         ' Another, live instance is running
+            NotRunning = Clear
+            AlreadyRunning = 3  ' A live instance with a main window: the caller goes on
         End Enum
 
         ''' <summary>

@@ -143,7 +143,7 @@ Namespace Services
             If uri Is Nothing Then Return False
             Dim str As String = uri.ToString()
             ' The base file name also contains the marker, so it is excluded by URI equality.
-            Return str.Contains("/Resources/Strings/Localization/TactileToLaser_Dyna.", StringComparison.OrdinalIgnoreCase) AndAlso Not uri.Equals(BaseUri)
+            Return str.IndexOf("/Resources/Strings/Localization/TactileToLaser_Dyna.", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso Not uri.Equals(BaseUri)
         End Function
 
         Private Function GetShortNameFromUri(ByVal uri As Uri) As String

@@ -38,7 +38,7 @@ Namespace Services
         Private Sub LogIfNeeded(ByVal value As ConversionProgress)
             If value Is Nothing Then Exit Sub
 
-            Dim nowTicks As Long = Environment.TickCount64
+            Dim nowTicks As Long = Stopwatch.GetTimestamp() \ (Stopwatch.Frequency \ 1000)
             Dim percent As Integer = If(value.Percent.HasValue, value.Percent.Value, -1)
             Dim status As String = value.StatusText
 

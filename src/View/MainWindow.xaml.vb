@@ -305,7 +305,7 @@ Partial Public Class MainWindow
             ' Ziel-Process ermitteln. Unter dotnet-Hosting ist ProcessPath auf die dotnet.exe gesetzt,
             ' weshalb das korrekte App-Executable primär aus MainModule.FileName bzw.
             ' dem Entry-Assembly-Pfad stammen muss.
-            Dim processPath = Environment.ProcessPath
+            Dim processPath = Process.GetCurrentProcess().MainModule?.FileName
             ' When the app is started through dotnet, ProcessPath is the dotnet host and not the
             ' app, so the module path is tried instead.
             If String.IsNullOrEmpty(processPath) OrElse processPath.EndsWith("dotnet.exe", StringComparison.OrdinalIgnoreCase) Then
