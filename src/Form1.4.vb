@@ -15,8 +15,6 @@ Partial Friend Class Form1
 
     Private _conversionService As IConversionService
 
-    Public Property AppWindowView As AppWindowView
-
 #Region "SignalR"
 
 #Region "Private"

@@ -4,6 +4,8 @@ Imports System.Windows.Threading
 Partial Friend Class Form1
     Inherits System.Windows.Forms.Form
 
+    Private Const ConstClassName As String = "Form1"
+
     Friend WithEvents CheckBox5 As CheckBox
 
     ''' <summary>
@@ -12,14 +14,14 @@ Partial Friend Class Form1
     ''' </summary>
     Private ReadOnly _core As New Services.AppCoreServices()
 
-    Private ReadOnly _pcdmisService As Services.IPcdmisAppService = _core.PcdmisService
+    Private ReadOnly _pcdmisService As PCDMISService = _core.PcdmisService
     Private ReadOnly _conversionTypeCommentWriter As Services.IConversionTypeCommentWriter = _core.ConversionTypeCommentWriter
     Private ReadOnly _userSettingsService As Services.IUserSettingsService = _core.UserSettings
     Private ReadOnly _partProgramPathService As Services.IPartProgramPathService = _core.PartProgramPathService
     Private ReadOnly _pcdmisProcessGuard As Services.IPcdmisProcessGuard = _core.PcdmisProcessGuard
     Private ReadOnly _pcdmisVersionResolver As Services.IPcdmisVersionResolver = _core.PcdmisVersionResolver
     Private ReadOnly _probeFileDetector As Services.IProbeFileDetector = _core.ProbeFileDetector
-    Private ReadOnly _tipDetector As Services.ITipDetector = _core.TipDetector
+    Private ReadOnly _tipDetector As Services.IPartProgramTipDetector = _core.TipDetector
     Private ReadOnly _pcdmisLifecycleService As Services.IPcdmisLifecycleService = _core.PcdmisLifecycleService
     Private ReadOnly _partProgramAlreadyOpenGuard As Services.IPartProgramAlreadyOpenGuard = _core.PartProgramAlreadyOpenGuard
 
@@ -28,6 +30,7 @@ Partial Friend Class Form1
     Private _pcdmisCreationService As Services.IPcdmisCreationService
     Private _partProgramSourceLoader As Services.IPartProgramSourceLoader
     Private _partProgramDestinationLoader As Services.IPartProgramDestinationLoader
+    Private _conversionFinalizer As Services.IConversionFinalizer
     Private ReadOnly _conversionLogWriter As New Services.ConversionLogWriter()
     ''' <summary>
     ''' Uses the log writer above, so it must stay below _conversionLogWriter.
@@ -42,11 +45,11 @@ Partial Friend Class Form1
     Private ReadOnly _conversionUiBridge As Services.IConversionUiBridge =
         New Services.WinFormsConversionUiBridge(Me,
                                                 AddressOf ResetConversionUi,
-                                                AddressOf SetConversionUiBusy,
-                                                AddressOf OnConversionSucceeded,
-                                                AddressOf OnConversionFailed,
+                                                AddressOf SetPcdmisVisibleCheck,
+                                                AddressOf TickElapsedDisplay,
+                                                AddressOf MarkConversionStarting,
                                                 AddressOf PersistAndExit)
-    Private ReadOnly _conversionProgress As Services.IConversionProgressReporter =
+    Private ReadOnly _conversionProgress As IProgress(Of Services.ConversionProgress) =
         New Services.LoggingConversionProgressReporter(
             New Services.SynchronousProgress(Of Services.ConversionProgress)(AddressOf ApplyConversionProgress))
 
@@ -121,6 +124,62 @@ Partial Friend Class Form1
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The exit service runs this before Application.Exit, so PC-DMIS is not left hidden and
+    ''' silent after this form exits, as with the Exit button.
+    ''' </summary>
+    Private Sub ExitApplication()
+        _pcdmisLifecycleService.RestoreInteractive()
+    End Sub
+
+    ' The four callbacks below are the conversion bridge's. The conversion runs on its own
+    ' thread, so each one is re-run on the UI thread, as ApplyConversionProgress is.
+
+    ''' <summary>
+    ''' After a failed preflight PC-DMIS is shown again, and the visibility box follows it.
+    ''' </summary>
+    Private Sub ResetConversionUi()
+        SetPcdmisVisibleCheck(True)
+    End Sub
+
+    ''' <summary>
+    ''' Check1's CheckStateChanged handler passes the state on to IWantPCDMISVisible, PC-DMIS and
+    ''' the view model.
+    ''' </summary>
+    Private Sub SetPcdmisVisibleCheck(wantVisible As Boolean)
+        If InvokeRequired Then
+            Invoke(New Action(Of Boolean)(AddressOf SetPcdmisVisibleCheck), wantVisible)
+            Return
+        End If
+        Check1.CheckState = If(wantVisible, CheckState.Checked, CheckState.Unchecked)
+        Check1.Checked = wantVisible
+    End Sub
+
+    ''' <summary>
+    ''' Called after each converted command. Timer1_Tick redraws the elapsed and the estimated
+    ''' remaining time.
+    ''' </summary>
+    Private Sub TickElapsedDisplay()
+        If InvokeRequired Then
+            Invoke(New Action(AddressOf TickElapsedDisplay))
+            Return
+        End If
+        Timer1_Tick(Timer1, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' StartTime is what Timer1_Tick measures from, so it is set before the first tick. Start is
+    ''' disabled for the rest of the run.
+    ''' </summary>
+    Private Sub MarkConversionStarting()
+        If InvokeRequired Then
+            Invoke(New Action(AddressOf MarkConversionStarting))
+            Return
+        End If
+        StartTime = Now
+        AppWindowView.IsStartConversionEnabled = False
+    End Sub
+
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)>
     Public Property AppWindowView As ViewModel.AppWindowView
 
@@ -143,7 +202,7 @@ Partial Friend Class Form1
 
             ' The DataSource is set before SelectedIndex is bound, so the bound index refers to
             ' the filled version list.
-            PCDVersionsCombobox.DataSource = AppWindowView.PCDVersionBindingList
+            PCDVersionsCombobox.DataSource = AppWindowView.PCDVersionsObservableCollection
             PCDVersionsCombobox.DataBindings.Add("SelectedIndex", AppWindowView.SettingsView, "SelectedPCDVersionIndex", False, DataSourceUpdateMode.OnPropertyChanged)
             CheckBox5.DataBindings.Add("Checked", AppWindowView.SettingsView, "CanEditComment", False, DataSourceUpdateMode.OnPropertyChanged)
             ' The Enabled bindings use Never and run only from view model to control. The control
@@ -405,7 +464,7 @@ Partial Friend Class Form1
     End Function
 
     Private _wpfSmokeTestApp As App
-    Private _wpfSmokeTestWindow As Views.WpfSmokeTestWindow
+    Private _wpfSmokeTestWindow As View.MainWindow
 
 
     Private Sub OpenWpfSmokeTestWindow()
@@ -446,6 +505,40 @@ Partial Friend Class Form1
             ' instead of reusing a half-built window.
             _wpfSmokeTestWindow = Nothing
             MessageBox.Show(ex.ToString(), "WPF View (Phase 3) — Smoke Test", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Where WPF is missing, OpenWpfSmokeTestWindow fails as a whole before its own Try runs, so
+    ''' the call has a Try here as well.
+    ''' </summary>
+    Private Sub OnOpenWpfSmokeTestWindowClick(sender As Object, e As EventArgs)
+        Try
+            OpenWpfSmokeTestWindow()
+        Catch ex As Exception
+            MessageBox.Show(ex.ToString(), "WPF View (Phase 3) — Smoke Test", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+    End Sub
+
+    Private Sub OnOpenLogFileClick(sender As Object, e As EventArgs)
+        OpenInShell(ViewModel.AppWindowView.CurrentLogFile, NameOf(OnOpenLogFileClick))
+    End Sub
+
+    Private Sub OnOpenLogFileFolderClick(sender As Object, e As EventArgs)
+        Dim logFile = ViewModel.AppWindowView.CurrentLogFile
+        OpenInShell(If(String.IsNullOrEmpty(logFile), Nothing, System.IO.Path.GetDirectoryName(logFile)), NameOf(OnOpenLogFileFolderClick))
+    End Sub
+
+    ''' <summary>
+    ''' Opens a file or folder with the same shell call ConversionFinalizer uses for the conversion
+    ''' log. With no path, nothing is opened.
+    ''' </summary>
+    Private Sub OpenInShell(path As String, caller As String)
+        If String.IsNullOrEmpty(path) Then Return
+        Try
+            CreateObject("shell.application").ShellExecute(path, "", "", "open", 1)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, $"{ConstClassName} - {caller}", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 

@@ -5,8 +5,12 @@
 Public Class ArgumentNullException
     Inherits System.ArgumentNullException
 
+    Public Sub New(paramName As String)
+        MyBase.New(paramName)
+    End Sub
+
     Public Shared Sub ThrowIfNull(argument As Object, Optional paramName As String = Nothing)
-        If argument Is Nothing Then Throw New System.ArgumentNullException(paramName)
+        If argument Is Nothing Then Throw New ArgumentNullException(paramName)
     End Sub
 End Class
 

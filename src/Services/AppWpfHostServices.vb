@@ -31,6 +31,153 @@ Public NotInheritable Class AppWpfHostServices
 
     Public ReadOnly AppCommands As IAppCommands
 
+    ''' <summary>
+    ''' Builds the WPF host on the thread that runs its window: the services Form1.BuildHostServices
+    ''' builds, with the WPF bridges below. The view model comes first, because the window, the
+    ''' blinker and the bridges need it; its commands forward to the services once they exist.
+    ''' </summary>
+    Public Sub New()
+        Core = New AppCoreServices()
+        ExitService = Core.ExitService
+
+        Dim commands As New DelegateAppCommands()
+        ViewModel = New AppWindowView(New WpfDialogService(),
+                                      New WpfUiDispatcher(Dispatcher.CurrentDispatcher),
+                                      commands)
+        ProbeStatusBlinker = New WpfProbeStatusBlinker(ViewModel)
+        Window = New MainWindow(ViewModel, ProbeStatusBlinker)
+        ' The conversion runs on its own thread, so the bridge's calls are marshalled to the
+        ' window's thread.
+        ConversionUiBridge = New DispatcherConversionUiBridge(
+            New WpfConversionUiBridge(Window, ViewModel, AddressOf PersistAndExit),
+            Window.Dispatcher)
+
+        ConversionService = New Services.ConversionService(
+             Nothing,
+             Core.ConversionDiagnostics,
+             Nothing,
+             Nothing,
+             Core.ConversionClock,
+             Core.ConversionPreflight,
+             Core.ConversionLogWriter,
+             New ConversionFinalizer(Core.PcdmisLifecycleService),
+             Core.PcdmisLifecycleService,
+             ConversionUiBridge)
+        ' The same diagnostics instance is shared with the conversion service, so both write to
+        ' one place.
+        ConversionContext.Initialize(Core.ConversionDiagnostics)
+
+        PcdmisCreationService = New Services.PcdmisCreationService(
+             Core.PcdmisVersionResolver,
+             Core.PcdmisLifecycleService,
+             Core.PartProgramAlreadyOpenGuard,
+             BuildCreationUiBridge(),
+             Sub(value) PCDMIS_Version(0).dblVersionNumber = value)
+
+        PartProgramSourceLoader = New Services.PartProgramSourceLoader(
+             Core.PartProgramAlreadyOpenGuard,
+             Core.ProbeFileDetector,
+             BuildSourceLoaderUiBridge())
+
+        Dim progress As IProgress(Of ConversionProgress) =
+            New LoggingConversionProgressReporter(
+                New SynchronousProgress(Of ConversionProgress)(AddressOf ApplyConversionProgress))
+        PartProgramDestinationLoader = New Services.PartProgramDestinationLoader(
+             BuildDestinationLoaderUiBridge(),
+             Core.TipDetector)
+        ' Destination loading reports into the same progress display as the conversion.
+        PartProgramDestinationLoader.Progress = progress
+
+        PcdmisOpenService = New Services.PcdmisOpenService(
+             Core.PcdmisProcessGuard,
+             Core.PcdmisLifecycleService,
+             BuildPcdmisOpenUiBridge(AddressOf PersistAndExit),
+             Function() PcdmisCreationService.Create(),
+             Function()
+                 ' Kept in strProbefilesPath, which the probe-name loader below reads.
+                 strProbefilesPath = Core.ProbeCatalog.GetProbefilesPath(PcdmisVersion)
+                 Return strProbefilesPath
+             End Function,
+             Sub() Core.ProbeCatalog.LoadInto(ViewModel, strProbefilesPath),
+             AddressOf PersistAndExit,
+             Function() strPCDMISLanguage)
+
+        PartProgramOpenService = New Services.PartProgramOpenService(
+             BuildPartProgramOpenUiBridge(),
+             Core.PartProgramPathService,
+             Core.PcdmisLifecycleService,
+             Function(path)
+                 ' SourcePPName is recorded before the source is opened.
+                 SourcePPName = path
+                 Return PartProgramSourceLoader.OpenSource(path, "OFFLINE")
+             End Function,
+             AddressOf IsPartialConversionSupported,
+             Function(path) PartProgramDestinationLoader.OpenFull(path, "OFFLINE"),
+             Function(path) PartProgramDestinationLoader.OpenPartial(path, "OFFLINE"),
+             Function()
+                 ' isValid starts as True. The answer is whatever VerifyCloudLabel leaves in it.
+                 Dim isValid As Boolean = True
+                 VerifyCloudLabel(isValid)
+                 Return isValid
+             End Function,
+             Sub()
+                 If PCDApp IsNot Nothing Then
+                     PCDApp.ActivePartProgram = PCDPP1
+                 End If
+             End Sub)
+
+        AppCommands = New AppCommandsAdapter(
+             ExitService,
+             ConversionService,
+             progress,
+             PcdmisOpenService,
+             PartProgramOpenService)
+        commands.OpenPcdmisAction = AddressOf AppCommands.OpenPcdmis
+        commands.OpenTactileAction = AddressOf AppCommands.OpenTactilePartProgram
+        commands.OpenLaserAction = AddressOf AppCommands.OpenLaserPartProgram
+        commands.StartConversionAction = AddressOf AppCommands.StartConversion
+        commands.ExitAction = AddressOf AppCommands.[Exit]
+
+        ' The view model's partial-conversion and conversion-mode switches reach the conversion
+        ' globals, as Form1's CheckBox3 and RadioButton handlers do.
+        AddHandler ViewModel.PropertyChanged, AddressOf OnViewModelPropertyChanged
+    End Sub
+
+    Private Sub OnViewModelPropertyChanged(sender As Object, e As PropertyChangedEventArgs)
+        Select Case e.PropertyName
+            Case NameOf(AppWindowView.IsPartialConversion)
+                ValidatePartialConversion()
+            Case NameOf(AppWindowView.IsConversionMode1), NameOf(AppWindowView.IsConversionMode2)
+                ApplyConversionModeToGlobals(ViewModel)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Writes a progress report into the view model; a field with no value leaves its property as
+    ''' it is. Reports come from the conversion thread, so this runs on the window's thread.
+    ''' </summary>
+    Private Sub ApplyConversionProgress(p As ConversionProgress)
+        If p Is Nothing Then Return
+        Window.Dispatcher.Invoke(
+            Sub()
+                If p.Percent.HasValue Then ViewModel.ConversionProgressPercent = p.Percent.Value
+                If p.ProgressText IsNot Nothing Then ViewModel.ConversionProgressText = p.ProgressText
+                If p.StatusText IsNot Nothing Then ViewModel.ConversionStatusText = p.StatusText
+                If p.ElapsedText IsNot Nothing Then ViewModel.ConversionElapsedTimeText = p.ElapsedText
+                If p.EstimatedText IsNot Nothing Then ViewModel.ConversionEstimatedTimeText = p.EstimatedText
+                If p.StartTimeText IsNot Nothing Then ViewModel.ConversionStartTimeText = p.StartTimeText
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Saves the user settings, then exits through the exit service, which restores PC-DMIS before
+    ''' the application shuts down.
+    ''' </summary>
+    Private Sub PersistAndExit()
+        Core.UserSettingsPersistence.Persist(ViewModel)
+        ExitService.[Exit]()
+    End Sub
+
     ' ==============================================================================================================
     ' WINFORMS / UI BRIDGE FACTORY METHODS
     ' ==============================================================================================================
@@ -41,12 +188,12 @@ Public NotInheritable Class AppWpfHostServices
             isVersionSelectorVisible:=Function() ViewModel.IsPCDVersionSelectorVisible,
             hideVersionSelector:=Sub() ViewModel.IsPCDVersionSelectorVisible = False,
             showVersionSelector:=Sub() ViewModel.IsPCDVersionSelectorVisible = True,
-            showVersionTooOld:=Sub()
+            showBelowMinimumVersion:=Sub()
                                    ShowMessage(
                                        "The minimum PC-DMIS version needed for the converter is 2013 MR1. Please use this version or newer!!",
                                        Window.Title, MessageBoxImage.Warning)
                                End Sub,
-            confirmOpenProgramBeforeCreation:=Function() As Boolean
+            promptCloseAlreadyOpenProgram:=Function() As Boolean
                                                   ' Only OK continues. Cancel or closing the box
                                                   ' returns False.
                                                   Return ShowMessage(
@@ -62,7 +209,7 @@ Public NotInheritable Class AppWpfHostServices
 
     Private Function BuildSourceLoaderUiBridge() As IPartProgramSourceLoaderUiBridge
         Return New WinFormsPartProgramSourceLoaderUiBridge(
-            confirmOpenPartProgramBeforeSourceOpen:=Function() As Boolean
+            promptCloseAlreadyOpenProgram:=Function() As Boolean
                                                         ShowMessage(
                                                             "There can't be part programs opened in " &
                                                             "PC●DMIS to start conversion process. Please " &
@@ -72,7 +219,7 @@ Public NotInheritable Class AppWpfHostServices
                                                             MessageBoxButton.OKCancel)
                                                         Return True
                                                     End Function,
-            setProbeArmSelectionStatus:=Sub(dualArm As Boolean)
+            applyAfterSourceLoadedUiState:=Sub(dualArm As Boolean)
                                             ' Arm 1 is always selectable. Arm 2 is selectable only
                                             ' on a dual-arm machine, and otherwise it is marked
                                             ' NotApplicable so it is not awaited.
@@ -103,10 +250,10 @@ Public NotInheritable Class AppWpfHostServices
                                                     ProbeBlinkTarget.ScanConversionType)
                                             End If
                                         End Sub,
-            setPcdmisVisible:=Sub(checked As Boolean)
+            markPcdmisVisibleCheck:=Sub(checked As Boolean)
                                   ViewModel.IsPCDMISVisible = checked
                               End Sub,
-            initializeProbesIfNeeded:=Sub()
+            ensureProbeFilesLoaded:=Sub()
                                           ' Probes load only while the arm 1 list is empty. If
                                           ' loading fails or the path is empty, the list stays
                                           ' empty and the next call tries again.
@@ -138,7 +285,7 @@ Public NotInheritable Class AppWpfHostServices
                                               End Try
                                           End If
                                       End Sub,
-            refreshGateForCurrentSelection:=Sub()
+            refreshOpenLaserEnabledState:=Sub()
                                                 ' Each selection change re-evaluates whether opening
                                                 ' the laser program is allowed and which status
                                                 ' indicators blink.
@@ -151,19 +298,19 @@ Public NotInheritable Class AppWpfHostServices
     Private Function BuildDestinationLoaderUiBridge() _
         As IPartProgramDestinationLoaderUiBridge
         Return New WinFormsPartProgramDestinationLoaderUiBridge(
-            resetPartialConversionToFullMode:=Sub()
+            disablePartialConversion:=Sub()
                                                   ViewModel.IsPartialConversionEnabled = False
                                               End Sub,
-            showDestinationFileExists:=Sub(fileName As String)
+            showPartProgramAlreadyExists:=Sub(fileName As String)
                                            ShowMessage(
                                                " The partprogram " & fileName & " exists. " &
                                                "Please DELETE it before continue.  ",
                                                Window.Title, MessageBoxImage.Warning)
                                        End Sub,
-            setPcdmisVisible:=Sub(checked As Boolean)
+            markPcdmisVisibleCheck:=Sub(checked As Boolean)
                                   ViewModel.IsPCDMISVisible = checked
                               End Sub,
-            startGlobalConversionType1Comments:=Async Sub()
+            appendGlobalConversionType1Comments:=Async Sub()
                                                         ' Async Sub returns no task, so the caller cannot
                                                         ' await it or see its exceptions, and an exception
                                                         ' thrown past this point would surface on the UI
@@ -181,7 +328,7 @@ Public NotInheritable Class AppWpfHostServices
                                                                  MessageBoxImage.Warning)
                                                         End Try
                                                     End Sub,
-            startGlobalConversionType2Comments:=Async Sub()
+            appendGlobalConversionType2Comments:=Async Sub()
                                                         ' Same pattern as the type 1 writer: errors must be
                                                         ' caught inside the Async Sub because nothing
                                                         ' upstream observes them.
@@ -196,16 +343,16 @@ Public NotInheritable Class AppWpfHostServices
                                                                  MessageBoxImage.Warning)
                                                         End Try
                                                     End Sub,
-            startBlinkScanConversionType:=Sub()
+            enableScanAutoSaveTimer:=Sub()
                                               ProbeStatusBlinker.Start(
                                                   ProbeBlinkTarget.ScanConversionType)
                                           End Sub,
-            showConversionTypeNotSupported:=Sub(header As String, message As String)
+            showLoaderError:=Sub(header As String, message As String)
                                                 ShowMessage(
                                                     message, header,
                                                     MessageBoxImage.Warning)
                                             End Sub,
-            handlePartialConversionMissingLabel:=Sub()
+            showPartialConversionLabelMissing:=Sub()
                                                      ' If this change reaches ValidatePartialConversion,
                                                      ' it only clears PartialConversion and shows no
                                                      ' second message.
@@ -229,7 +376,7 @@ Public NotInheritable Class AppWpfHostServices
             finalizeConversionHost As Action) _
         As IPcdmisOpenUiBridge
         Return New WinFormsPcdmisOpenUiBridge(
-            setBusyCursor:=Sub(busy As Boolean)
+            setCursor:=Sub(busy As Boolean)
                                ' This callback may run off the UI thread, and Mouse.OverrideCursor
                                ' has to be set on the dispatcher thread. Nothing overrides the
                                ' cursor when busy is False, so element cursors apply again.
@@ -239,7 +386,7 @@ Public NotInheritable Class AppWpfHostServices
                                             If(busy, Cursors.AppStarting, Nothing)
                                     End Sub)
                            End Sub,
-            enableChoosePartprogramsMode:=Sub()
+            applyPostOpenUiState:=Sub()
                                               ' Returns the controls to the state for choosing a
                                               ' source program: partial conversion off, tactile
                                               ' open on, PC-DMIS open off and PC-DMIS shown.
@@ -249,13 +396,13 @@ Public NotInheritable Class AppWpfHostServices
                                               ViewModel.IsPCDMISVisibleCheckEnabled = True
                                               ViewModel.IsPCDMISVisible = True
                                           End Sub,
-            finalizeConversion:=finalizeConversionHost
+            exitApplication:=finalizeConversionHost
         )
     End Function
 
     Private Function BuildPartProgramOpenUiBridge() As IPartProgramOpenUiBridge
         Return New WinFormsPartProgramOpenUiBridge(
-            browseForPartProgram:=Function() As String
+            promptForTactile:=Function() As String
                                       Dim dialog = New Microsoft.Win32.OpenFileDialog With {
                                           .Filter = "PC●DMIS Partprograms | *.prg",
                                           .CheckFileExists = True
@@ -267,16 +414,16 @@ Public NotInheritable Class AppWpfHostServices
                                       Return If(dialog.ShowDialog(Window).GetValueOrDefault(False),
                                                  dialog.FileName, String.Empty)
                                   End Function,
-            disableOpenTactile:=Sub()
+            markTactileStarting:=Sub()
                                     ViewModel.IsOpenTactileEnabled = False
                                 End Sub,
-            showSourcePartprogramPath:=Sub(path As String)
+            showSource:=Sub(path As String)
                                            ViewModel.SourcePartprogramPath = path
                                        End Sub,
-            showLaserPartprogramPath:=Sub(path As String)
+            showDestination:=Sub(path As String)
                                           ViewModel.DestinationPartprogramPath = path
                                       End Sub,
-            onCloudLabelSelectionCanceled:=Sub()
+            resetAfterError:=Sub()
                                                ViewModel.IsOpenLaserEnabled = False
                                                ViewModel.IsOpenTactileEnabled = True
                                                ' Restores the placeholder texts so the path boxes
@@ -286,13 +433,13 @@ Public NotInheritable Class AppWpfHostServices
                                                ViewModel.DestinationPartprogramPath =
                                                    "Destination laser partprogram"
                                            End Sub,
-            enablePartialConversion:=Sub()
+            enablePartial:=Sub()
                                          ViewModel.IsPartialConversionEnabled = True
                                      End Sub,
-            disableCreateLaserPartprogram:=Sub()
+            markLaserStarting:=Sub()
                                                ViewModel.IsOpenLaserEnabled = False
                                            End Sub,
-            onCloudLabelSelectionSuccess:=Sub(canStart As Boolean)
+            applyLaserSuccess:=Sub(canStart As Boolean)
                                               ' The conversion type is locked once the CLOUD label
                                               ' is accepted. Start becomes enabled only when
                                               ' canStart is True, and it is never disabled here.
@@ -301,13 +448,13 @@ Public NotInheritable Class AppWpfHostServices
                                               If canStart Then _
                                                   ViewModel.IsStartConversionEnabled = True
                                           End Sub,
-            reEnableCreateLaserPartprogram:=Sub()
+            resetLaserAfterError:=Sub()
                                                 ' Re-enabling both controls lets the user redo the
                                                 ' laser program step and change the conversion type.
                                                 ViewModel.IsOpenLaserEnabled = True
                                                 ViewModel.IsConversionTypeEnabled = True
                                             End Sub,
-            showMissingCloudLabelError:=Sub()
+            showMissingCloud:=Sub()
                                             ShowMessage(
                                                 "I can't find the ""CLOUD"" label indicating " &
                                                 "the CLOUD position. Please add a label " &
@@ -317,7 +464,7 @@ Public NotInheritable Class AppWpfHostServices
 
                                             ViewModel.IsPCDMISVisible = True
                                         End Sub,
-            showConversionTypeNotSupported:=Sub(header As String, message As String)
+            showLaserError:=Sub(header As String, message As String)
                                                 ShowMessage(
                                                     message, header, MessageBoxImage.Warning)
                                             End Sub

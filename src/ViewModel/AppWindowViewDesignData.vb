@@ -23,7 +23,7 @@ Public Class AppWindowViewDesignData
     Public Property IsPCDVersionSelectorVisible As Boolean = True
     Public Property IsClippingGroupVisible As Boolean = True
     'PCDVersion
-    Public Property PCDVersionsList As New ObjectModel.ObservableCollection(Of String) From {
+    Public Property PCDVersionsObservableCollection As New ObjectModel.ObservableCollection(Of String) From {
         "PC-DMIS 2023.2",
         "PC-DMIS 2024.1",
         "PC-DMIS 2024.2"

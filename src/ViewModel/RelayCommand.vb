@@ -1,6 +1,5 @@
 Imports System.Windows
 Imports System.Windows.Input
-Imports LaserConverter.LaserConverter
 Imports LaserConverter.Services
 
 Namespace ViewModel
@@ -161,6 +160,18 @@ Namespace ViewModel
         PendingSelection = 0     ' "click on the arm-name you want to convert"
         Selected = 1             ' arm-name is selected
         DropDownOpen = 2         ' probe dropdown is open (either on user click or auto-open)
+        ' Other names the hosts give these states. A choice still missing is a pending one, which
+        ' Form1 highlights. The blinkers alternate the pending look and the normal look: WinForms
+        ' as Warning/Default, WPF as Yellow/Green (the colours ProbeStatusToColorConverter gives
+        ' pending and selected). An arm 2 the program lacks needs no choice and counts as done,
+        ' as Form1 marks it Selected.
+        Missing = PendingSelection
+        Warning = PendingSelection
+        Yellow = PendingSelection
+        [Default] = Selected
+        Green = Selected
+        None = Selected
+        NotApplicable = Selected
     End Enum
 
 End Namespace
