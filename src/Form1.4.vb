@@ -78,6 +78,19 @@ Partial Friend Class Form1
 
     End Sub
 
+    ''' <summary>
+    ''' Kept apart from Form1_Load: where WPF is missing, a method that names its types fails as a
+    ''' whole, and the caller's silent catch keeps the default icon.
+    ''' </summary>
+    Private Shared Function LoadResourceIcon() As System.Drawing.Icon
+        Dim uri = New Uri("pack://application:,,,/Resources/TactileToLaser.ico", UriKind.Absolute)
+        ' GetResourceStream returns Nothing for a missing resource. Reading .Stream
+        ' then throws, and the silent catch keeps the default icon.
+        Using stream = System.Windows.Application.GetResourceStream(uri).Stream
+            Return New System.Drawing.Icon(stream)
+        End Using
+    End Function
+
     Private Async Sub Form1_Load(eventSender As Object, eventArgs As EventArgs) Handles MyBase.Load
         Try
 
@@ -87,12 +100,7 @@ Partial Friend Class Form1
                     Me.Icon = ico
                 Else
                     ' Fall back to resource file if no exe icon found
-                    Dim uri = New Uri("pack://application:,,,/Resources/TactileToLaser.ico", UriKind.Absolute)
-                    ' GetResourceStream returns Nothing for a missing resource. Reading .Stream
-                    ' then throws, and the silent catch keeps the default icon.
-                    Using stream = System.Windows.Application.GetResourceStream(uri).Stream
-                        Me.Icon = New System.Drawing.Icon(stream)
-                    End Using
+                    Me.Icon = LoadResourceIcon()
                 End If
             Catch
                 ' Silent fallback - window will use default icon

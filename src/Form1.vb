@@ -463,8 +463,9 @@ Partial Friend Class Form1
         Return New ViewModel.AppWindowView(dialogService, uiDispatcher, commands)
     End Function
 
-    Private _wpfSmokeTestApp As App
-    Private _wpfSmokeTestWindow As View.MainWindow
+    ' Held as Object: where WPF is missing, a form with a field of a WPF type cannot load.
+    Private _wpfSmokeTestApp As Object
+    Private _wpfSmokeTestWindow As Object
 
 
     Private Sub OpenWpfSmokeTestWindow()
@@ -495,7 +496,7 @@ Partial Friend Class Form1
 
             ' A closed WPF window cannot be shown again. Clearing the reference makes the next
             ' open build a fresh window.
-            AddHandler _wpfSmokeTestWindow.Closed, Sub()
+            AddHandler DirectCast(_wpfSmokeTestWindow, View.MainWindow).Closed, Sub()
                                                        _wpfSmokeTestWindow = Nothing
                                                    End Sub
 

@@ -7,15 +7,9 @@ Namespace Models.Localization
             If String.IsNullOrEmpty(key) Then Return String.Empty
 
             Try
-                'Copied from https://learn.microsoft.com/en-us/dotnet/framework/wpf/app-development/how-to-find-a-resource-in-a-xaml-file
-                Dim app As System.Windows.Application = System.Windows.Application.Current
-                If app IsNot Nothing Then
-                    If app.Resources IsNot Nothing Then
-                        Dim res As Object = app.TryFindResource(key)
-                        If res IsNot Nothing Then
-                            Return Convert.ToString(res)
-                        End If
-                    End If
+                Dim res As Object = FindApplicationResource(key)
+                If res IsNot Nothing Then
+                    Return Convert.ToString(res)
                 End If
             Catch
             End Try
@@ -23,6 +17,21 @@ Namespace Models.Localization
             ' Without a WPF Application, without a matching resource, or after a failed lookup,
             ' the key itself is returned as the visible text.
             Return key
+        End Function
+
+        ''' <summary>
+        ''' Kept apart from Lookup: where WPF is missing, a method that names its types fails as a
+        ''' whole, and Lookup's catch then returns the key.
+        ''' </summary>
+        Private Function FindApplicationResource(key As String) As Object
+            'Copied from https://learn.microsoft.com/en-us/dotnet/framework/wpf/app-development/how-to-find-a-resource-in-a-xaml-file
+            Dim app As System.Windows.Application = System.Windows.Application.Current
+            If app IsNot Nothing Then
+                If app.Resources IsNot Nothing Then
+                    Return app.TryFindResource(key)
+                End If
+            End If
+            Return Nothing
         End Function
 
         Public Function LookupFormat(key As String, fallbackFormat As String, ParamArray args() As Object) As String
