@@ -1,5 +1,4 @@
 Imports System.IO
-Imports Microsoft.Win32
 Imports Xunit
 
 ''' <summary>The probe folder and probe files of a PC-DMIS version (job: choose the laser probe file).</summary>
@@ -7,7 +6,7 @@ Public Class PcdmisServiceTests
 
     Private Shared Function WriteVersionSettings(version As String, values As IDictionary(Of String, String)) As String
         Dim keyPath = PcdmisSettings.PC_DMIS_InstalledVersions.RootKey & "\" & version & "\Option"
-        Using key = Registry.CurrentUser.CreateSubKey(keyPath)
+        Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(keyPath)
             For Each pair In values
                 key.SetValue(pair.Key, pair.Value)
             Next
@@ -30,7 +29,7 @@ Public Class PcdmisServiceTests
             Assert.Equal(folder, probePath)
             Assert.Equal({"LASER_A.PRB"}, service.GetProbeFileNames(probePath).ToArray())
         Finally
-            Registry.CurrentUser.DeleteSubKeyTree(key)
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(key)
             Directory.Delete(folder, True)
         End Try
     End Sub
@@ -44,7 +43,7 @@ Public Class PcdmisServiceTests
             Dim ex = Assert.Throws(Of InvalidOperationException)(Function() New PCDMISService().GetProbefilesPath(version))
             Assert.Equal("SearchOrder - Error", ex.Message)
         Finally
-            Registry.CurrentUser.DeleteSubKeyTree(key)
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(key)
         End Try
     End Sub
 
