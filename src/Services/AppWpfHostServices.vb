@@ -138,18 +138,181 @@ Public NotInheritable Class AppWpfHostServices
         commands.StartConversionAction = AddressOf AppCommands.StartConversion
         commands.ExitAction = AddressOf AppCommands.[Exit]
 
-        ' The view model's partial-conversion and conversion-mode switches reach the conversion
-        ' globals, as Form1's CheckBox3 and RadioButton handlers do.
+        ' Form1's start (its constructor and Form1_Load): the user settings store is upgraded
+        ' once; the host-neutral defaults are applied (decimal point, registry keys, default
+        ' clipping values into the globals and the view model); the installed versions reach the
+        ' globals; the saved user settings are restored into the view model.
+        Core.UserSettings.UpgradeIfNeeded()
+        Core.DefaultsBootstrapper.BootstrapHostNeutral(ViewModel)
+        Core.PcdmisVersionMirror.PopulateGlobals(ViewModel)
+        Core.UserSettingsPersistence.RestoreToViewModel(ViewModel)
+
+        ' The view model's choices reach the globals the conversion reads: all of them once now,
+        ' each again when it changes, as Form1's handlers of the matching controls do.
+        ApplyViewModelToGlobals()
         AddHandler ViewModel.PropertyChanged, AddressOf OnViewModelPropertyChanged
+
+        ' A PC-DMIS that is already running is adopted once the window shows, as Form1_Load does
+        ' after the form is drawn; the user settings are saved when the window closes, as Form1
+        ' saves them when it closes.
+        AddHandler Window.ContentRendered, AddressOf OnWindowContentRendered
+        AddHandler Window.Closing, AddressOf OnWindowClosing
     End Sub
 
     Private Sub OnViewModelPropertyChanged(sender As Object, e As PropertyChangedEventArgs)
-        Select Case e.PropertyName
-            Case NameOf(AppWindowView.IsPartialConversion)
-                ValidatePartialConversion()
+        ' Like Form1's handlers, a failure here never reaches the control that made the change.
+        Try
+            Select Case e.PropertyName
+                Case NameOf(AppWindowView.IsPartialConversion)
+                    ValidatePartialConversion()
+                Case NameOf(AppWindowView.ScanConversionTypeIndex)
+                    ApplyOptionToGlobals(e.PropertyName)
+                    RefreshScanConversionTypeState()
+                Case NameOf(AppWindowView.IsClipAutoEnabled)
+                    ApplyOptionToGlobals(e.PropertyName)
+                    ' Switching automatic clipping on loads the default clipping values (flags
+                    ' off), as Form1's Check7 does; their changes come back here as well.
+                    If ViewModel.IsClipAutoEnabled Then ViewModel.ClippingValues.CopyFrom(New Models.ClippingValues())
+                Case NameOf(AppWindowView.SelectedProbeArm1)
+                    If String.IsNullOrEmpty(ViewModel.SelectedProbeArm1) Then MarkProbeMissing(ProbeBlinkTarget.Arm1)
+                    ApplyOptionToGlobals(e.PropertyName)
+                Case NameOf(AppWindowView.SelectedProbeArm2)
+                    ' Arm 2 is awaited only while it can be chosen, as the window's reset code does.
+                    If ViewModel.IsProbeArm2Enabled AndAlso String.IsNullOrEmpty(ViewModel.SelectedProbeArm2) Then
+                        MarkProbeMissing(ProbeBlinkTarget.Arm2)
+                    End If
+                    ApplyOptionToGlobals(e.PropertyName)
+                Case Else
+                    ApplyOptionToGlobals(e.PropertyName)
+            End Select
+        Catch ex As Exception
+            Trace.WriteLine($"{NameOf(AppWpfHostServices)} - {e.PropertyName}: {ex.Message}")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Every choice once, at start, after the restore. The partial conversion is left off: no source
+    ''' program is open yet to hold the CONV_START label, and opening PC-DMIS clears the choice. The
+    ''' probe selection counts only once a source program is open.
+    ''' </summary>
+    Private Sub ApplyViewModelToGlobals()
+        For Each propertyName In {NameOf(AppWindowView.IsConversionMode1),
+                                  NameOf(AppWindowView.ScanConversionTypeIndex),
+                                  NameOf(AppWindowView.IsPCDMISVisible),
+                                  NameOf(AppWindowView.IsConvertEdgePoints),
+                                  NameOf(AppWindowView.IsClipAutoEnabled),
+                                  NameOf(Models.ClippingValues.ClipSP_H), NameOf(Models.ClippingValues.ClipSP_V),
+                                  NameOf(Models.ClippingValues.ClipEP_H), NameOf(Models.ClippingValues.ClipEP_V),
+                                  NameOf(Models.ClippingValues.ClipEP_Indent), NameOf(Models.ClippingValues.ClipEP_Spacer),
+                                  NameOf(Models.ClippingValues.Clip2D_H), NameOf(Models.ClippingValues.Clip2D_V),
+                                  NameOf(Models.ClippingValues.Clip2DInternal), NameOf(Models.ClippingValues.Clip2DExternal),
+                                  NameOf(Models.ClippingValues.Clip3D_H), NameOf(Models.ClippingValues.Clip3D_V),
+                                  NameOf(Models.ClippingValues.CylInternal), NameOf(Models.ClippingValues.CylExternal),
+                                  NameOf(Models.ClippingValues.IsClipPlane),
+                                  NameOf(Models.ClippingValues.IsCylinderStud),
+                                  NameOf(Models.ClippingValues.IsCylAdapt)}
+            ApplyOptionToGlobals(propertyName)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Writes one choice of the view model into the globals the conversion reads, as Form1's
+    ''' handlers of RadioButton1/2, ComboBox3, Check1, Check6, Check7, the clipping text boxes,
+    ''' CheckBox1/2/4 and ComboBox1/2 do. The clipping values arrive under their own names, which
+    ''' the view model raises again for its ClippingValues. Other names change nothing.
+    ''' </summary>
+    Private Sub ApplyOptionToGlobals(propertyName As String)
+        Dim clipping As Models.ClippingValues = ViewModel.ClippingValues
+        Select Case propertyName
             Case NameOf(AppWindowView.IsConversionMode1), NameOf(AppWindowView.IsConversionMode2)
                 ApplyConversionModeToGlobals(ViewModel)
+            Case NameOf(AppWindowView.ScanConversionTypeIndex)
+                ScanConversionType = ViewModel.ScanConversionTypeIndex
+            Case NameOf(AppWindowView.IsPCDMISVisible)
+                IWantPCDMISVisible = ViewModel.IsPCDMISVisible
+                Core.PcdmisLifecycleService.SetVisible(IWantPCDMISVisible)
+            Case NameOf(AppWindowView.IsConvertEdgePoints)
+                ConvertFeaturesToEdgePoints = ViewModel.IsConvertEdgePoints
+            Case NameOf(AppWindowView.IsClipAutoEnabled)
+                ClippingParametersAuto = ViewModel.IsClipAutoEnabled
+            Case NameOf(Models.ClippingValues.ClipSP_H) : HCSurfacePoints = clipping.ClipSP_H
+            Case NameOf(Models.ClippingValues.ClipSP_V) : VCSurfacePoints = clipping.ClipSP_V
+            Case NameOf(Models.ClippingValues.ClipEP_H) : HCEdgePoints = clipping.ClipEP_H
+            Case NameOf(Models.ClippingValues.ClipEP_V) : VCEdgePoints = clipping.ClipEP_V
+            Case NameOf(Models.ClippingValues.ClipEP_Indent) : IndentEdgePoints = clipping.ClipEP_Indent
+            Case NameOf(Models.ClippingValues.ClipEP_Spacer) : SpacerEdgePoints = clipping.ClipEP_Spacer
+            Case NameOf(Models.ClippingValues.Clip2D_H) : HC2DFeatures = clipping.Clip2D_H
+            Case NameOf(Models.ClippingValues.Clip2D_V) : VC2DFeatures = clipping.Clip2D_V
+            Case NameOf(Models.ClippingValues.Clip2DInternal) : CPInternal2DFeatures = clipping.Clip2DInternal
+            Case NameOf(Models.ClippingValues.Clip2DExternal) : CPExternal2DFeatures = clipping.Clip2DExternal
+            Case NameOf(Models.ClippingValues.Clip3D_H) : HCCylinder = clipping.Clip3D_H
+            Case NameOf(Models.ClippingValues.Clip3D_V) : VCCylinder = clipping.Clip3D_V
+            Case NameOf(Models.ClippingValues.CylInternal) : CPInternalCylinder = clipping.CylInternal
+            Case NameOf(Models.ClippingValues.CylExternal) : CPExternalCylinder = clipping.CylExternal
+            Case NameOf(Models.ClippingValues.IsClipPlane) : CP2DFeatures = clipping.IsClipPlane
+            Case NameOf(Models.ClippingValues.IsCylinderStud)
+                StudsPP = clipping.IsCylinderStud
+                ' Adaptive cylinders go with studs only, as Form1's CheckBox2 unchecks CheckBox4.
+                ViewModel.IsCylAdaptEnabled = StudsPP
+                If Not StudsPP Then clipping.IsCylAdapt = False
+            Case NameOf(Models.ClippingValues.IsCylAdapt) : MeasCylAdapt = clipping.IsCylAdapt
+            Case NameOf(AppWindowView.SelectedProbeArm1), NameOf(AppWindowView.SelectedProbeArm2)
+                ' The laser probe names reach ProbeFileNameArm1/2 once every active arm has one
+                ' and the source program is open.
+                OpenLaserGate.Refresh(ViewModel, ProbeStatusBlinker)
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' As Form1's ComboBox3_DropDownClosed: a chosen scan conversion type stops its prompt and, with
+    ''' the laser program open, allows the start; with none chosen the prompt returns once the laser
+    ''' program is open.
+    ''' </summary>
+    Private Sub RefreshScanConversionTypeState()
+        If ScanConversionType <> -1 Then
+            ProbeStatusBlinker.Stop(ProbeBlinkTarget.ScanConversionType)
+        ElseIf PCDPP2 IsNot Nothing Then
+            ProbeStatusBlinker.Start(ProbeBlinkTarget.ScanConversionType)
+        End If
+        If PCDPP2 IsNot Nothing AndAlso ScanConversionType <> -1 Then
+            ViewModel.IsStartConversionEnabled = True
+            ViewModel.ScanConversionTypeStatus = ProbeSelectionStatus.Selected
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' As Form1's ComboBox1/ComboBox2 handlers for an empty choice: the arm's probe is no longer
+    ''' accepted and its prompt blinks until a probe is chosen (after Reset probe selection or Reset
+    ''' Settings, too).
+    ''' </summary>
+    Private Sub MarkProbeMissing(target As ProbeBlinkTarget)
+        ProbeFilesOK = False
+        If target = ProbeBlinkTarget.Arm1 Then
+            ProbeFileArm1_OK = False
+        Else
+            ProbeFileArm2_OK = False
+        End If
+        ProbeStatusBlinker.Start(target)
+    End Sub
+
+    ''' <summary>
+    ''' Runs once, after the window is first drawn: as Form1.PreselectRunningPcdmisVersion, a running
+    ''' PC-DMIS preselects its version and is adopted with its active program, under a wait cursor.
+    ''' </summary>
+    Private Sub OnWindowContentRendered(sender As Object, e As EventArgs)
+        RemoveHandler Window.ContentRendered, AddressOf OnWindowContentRendered
+        Try
+            If Not Core.PcdmisAdoption.PreselectRunningVersion(ViewModel) Then Return
+            Using New WaitCursorScope(Window)
+                Core.PcdmisAdoption.AttachAndAdoptIfRunning(ViewModel, ProbeStatusBlinker, BuildAdoptionUiBridge())
+            End Using
+        Catch ex As Exception
+            ShowMessage(ex.Message, $"{NameOf(AppWpfHostServices)} - {NameOf(OnWindowContentRendered)}", MessageBoxImage.Warning)
+        End Try
+    End Sub
+
+    Private Sub OnWindowClosing(sender As Object, e As CancelEventArgs)
+        Core.UserSettingsPersistence.Persist(ViewModel)
     End Sub
 
     ''' <summary>
@@ -398,6 +561,24 @@ Public NotInheritable Class AppWpfHostServices
                                           End Sub,
             exitApplication:=finalizeConversionHost
         )
+    End Function
+
+    ''' <summary>
+    ''' Form1.BuildAdoptionUiBridge for the window: the paths and the PC-DMIS visible choice go to
+    ''' the view model, the probe files into its lists, and several open programs end the
+    ''' application with the user settings saved.
+    ''' </summary>
+    Private Function BuildAdoptionUiBridge() As IPcdmisAdoptionUiBridge
+        Return New DelegatingPcdmisAdoptionUiBridge(
+            showSourcePath:=Sub(path As String) ViewModel.SourcePartprogramPath = path,
+            showDestinationPath:=Sub(path As String) ViewModel.DestinationPartprogramPath = path,
+            markPcdmisVisibleChecked:=Sub() ViewModel.IsPCDMISVisible = True,
+            loadProbeFilesIntoUi:=Sub(probesPath As String) Core.ProbeCatalog.LoadInto(ViewModel, probesPath),
+            promptMultipleProgramsOpenAndExit:=Sub()
+                                                   ShowMessage(Models.Localization.LocalizedResource.Lookup("MsgBox_MultipleProgramsOpen"),
+                                                               Window.Title, MessageBoxImage.Error)
+                                                   PersistAndExit()
+                                               End Sub)
     End Function
 
     Private Function BuildPartProgramOpenUiBridge() As IPartProgramOpenUiBridge

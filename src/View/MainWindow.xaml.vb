@@ -964,6 +964,9 @@ Partial Public Class MainWindow
             ' settings may be Nothing, in which case ResolveInitial receives Nothing.
             Dim resolved = LanguageManager.ResolveInitial(settings?.Language)
             LanguageManager.Apply(resolved)
+            ' Apply gives this thread the language's number format (de, cs: decimal comma); the
+            ' conversion's numbers keep the decimal point, as at start.
+            ChangeRegionalSettings()
         Catch ex As Exception
             Trace.WriteLine($"LanguageManager: ApplyPersistedLanguage fehlgeschlagen: {ex}")
         End Try
@@ -971,6 +974,8 @@ Partial Public Class MainWindow
 
     Private Sub ExecuteSetLanguage(shortName As String)
         LanguageManager.Apply(shortName)
+        ' The decimal point stays, as in ApplyPersistedLanguage.
+        ChangeRegionalSettings()
         ' Persistieren sofort; siehe ApplyPersistedLanguage.
         Try
             Dim settings = _vm?.SettingsView
