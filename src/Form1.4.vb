@@ -134,7 +134,7 @@ Partial Friend Class Form1
             Check6.CheckState = CheckState.Indeterminate
             Check6.CheckState = CheckState.Unchecked
             Check7.CheckState = CheckState.Unchecked
-            Check7.CheckState = CheckState.Indeterminate
+            Check7.CheckState = CheckState.Checked
 
             'allow the window to render the visible state (cursor Wait) before the startup actions
             Await Task.Yield()

@@ -122,6 +122,7 @@ Public Class SettingsView
             _Settings.SelectedPCDVersionIndex = value
             _Settings.XMLSerialize(FISettings.FullName)
             OnPropertyChanged("SelectedPCDVersionIndex")
+            RaiseEvent SelectedPCDVersionIndexChanged(Me, EventArgs.Empty)
         End Set
 
     End Property
@@ -148,6 +149,7 @@ Public Class SettingsView
             _Settings.CanEditComment = value
             _Settings.XMLSerialize(FISettings.FullName)
             Me.OnPropertyChanged("CanEditComment")
+            RaiseEvent CanEditCommentChanged(Me, EventArgs.Empty)
         End Set
     End Property
 
@@ -197,6 +199,11 @@ Public Class SettingsView
     ' NotifyPropertyChanged Implementation
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+
+    ' The WinForms data binding of Mono follows a property through its <name>Changed event only,
+    ' not through PropertyChanged: one for each property Form1 binds a control to.
+    Public Event SelectedPCDVersionIndexChanged As EventHandler
+    Public Event CanEditCommentChanged As EventHandler
     ''' <summary>
     ''' Overridable so derived classes can hook every change notification.
     ''' </summary>
