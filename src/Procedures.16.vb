@@ -123,8 +123,7 @@ Loopdemnuevo:
             ' The status text needs both IDs and both type descriptions, so it is skipped if
             ' either command is Nothing.
             If Not Cmd1 Is Nothing And Not CmdMemory(ct1) Is Nothing Then
-                Form1.AppWindowView.ConversionStatusText = LocalizedResource.LookupFormat("Status_ConvertedCommand_Format", "Converted command    {0} Type: {1}  >>>>  {2} Type: {3}", Cmd1.ID, Cmd1.TypeDescription, CmdMemory(ct1).ID, CmdMemory(ct1).TypeDescription)
-                Form1.Label2.Text = Form1.AppWindowView.ConversionStatusText
+                RunProgress?.Report(New Services.ConversionProgress() With {.StatusText = LocalizedResource.LookupFormat("Status_ConvertedCommand_Format", "Converted command    {0} Type: {1}  >>>>  {2} Type: {3}", Cmd1.ID, Cmd1.TypeDescription, CmdMemory(ct1).ID, CmdMemory(ct1).TypeDescription)})
             End If
             Await Task.Yield()
         Next

@@ -158,9 +158,10 @@ Partial Module Procedures
             If ConvertedFeature Then
                 RetVal = Cmd2.PutText(SpacerEdgePoints, CType(75, ENUM_FIELD_TYPES), 0)
                 RetVal = Cmd2.PutText(IndentEdgePoints, CType(36, ENUM_FIELD_TYPES), 0)
-                ' Replaces the HCSurfacePoints value just written to field 899, so converted
-                ' features keep only HCEdgePoints there.
+                ' Replaces the surface values just written to fields 899 and 900, so converted
+                ' features keep the edge point values there, as CasoEdgePoints writes them.
                 RetVal = Cmd2.PutText(HCEdgePoints, CType(899, ENUM_FIELD_TYPES), 0)
+                RetVal = Cmd2.PutText(VCEdgePoints, CType(900, ENUM_FIELD_TYPES), 0)
             End If
         End If
         If ConvertedFeature Then

@@ -375,13 +375,11 @@ Partial Module Procedures
             ' Progress uses TotalCommands rather than CMDs1.Count. Command 50 of 200 gives 0.25,
             ' shown as 25.
             Dim intProgressPercent As Integer = Math.Round(i / TotalCommands, 2) * 100
-            Form1.AppWindowView.ConversionProgressPercent = intProgressPercent
-            Form1.ProgressBar1.Value = Form1.AppWindowView.ConversionProgressPercent
+            RunProgress?.Report(New ConversionProgress() With {.Percent = intProgressPercent})
 
         Next
         ConversionContext.Diagnostics.RecordInfo("#")
-        Form1.AppWindowView.ConversionProgressPercent = 0
-        Form1.ProgressBar1.Value = Form1.AppWindowView.ConversionProgressPercent
+        RunProgress?.Report(New ConversionProgress() With {.Percent = 0})
     End Function
 
 End Module

@@ -150,9 +150,8 @@ Partial Module Procedures
 
                     If (Cmd1 IsNot Nothing) And (Cmd2 IsNot Nothing) Then
 
-                        Form1.AppWindowView.ConversionStatusText = LocalizedResource.LookupFormat("Status_ConvertedCommand_Format", "Converted command    {0} Type: {1}  >>>>  {2} Type: {3}",
-                                                                Cmd1.ID, Cmd1.TypeDescription, Cmd2.ID, Cmd2.TypeDescription)
-                        Form1.Label2.Text = Form1.AppWindowView.ConversionStatusText
+                        RunProgress?.Report(New Services.ConversionProgress() With {.StatusText = LocalizedResource.LookupFormat("Status_ConvertedCommand_Format", "Converted command    {0} Type: {1}  >>>>  {2} Type: {3}",
+                                                                Cmd1.ID, Cmd1.TypeDescription, Cmd2.ID, Cmd2.TypeDescription)})
 
                     End If
 
@@ -465,9 +464,8 @@ Partial Module Procedures
                     ' English fallback. Label2 shows the same text.
                     If (Cmd1 IsNot Nothing) And (Cmd2 IsNot Nothing) Then
 
-                        Form1.AppWindowView.ConversionStatusText = LocalizedResource.LookupFormat("Status_ConvertedCommand_Format", "Converted command    {0} Type: {1}  >>>>  {2} Type: {3}",
-                                                                Cmd1.ID, Cmd1.TypeDescription, Cmd2.ID, Cmd2.TypeDescription)
-                        Form1.Label2.Text = Form1.AppWindowView.ConversionStatusText
+                        RunProgress?.Report(New Services.ConversionProgress() With {.StatusText = LocalizedResource.LookupFormat("Status_ConvertedCommand_Format", "Converted command    {0} Type: {1}  >>>>  {2} Type: {3}",
+                                                                Cmd1.ID, Cmd1.TypeDescription, Cmd2.ID, Cmd2.TypeDescription)})
 
                     End If
 

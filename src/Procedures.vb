@@ -129,6 +129,12 @@ Partial Module Procedures
     Public IWantPCDMISVisible As Boolean = True
     Public PortableConversion As Boolean = False
     ''' <summary>
+    ''' The running conversion's progress, set by ConversionService at the start of a run. The scan
+    ''' steps report through it to the host's display; the form's default instance would be a new,
+    ''' hidden form on the conversion thread.
+    ''' </summary>
+    Public RunProgress As IProgress(Of Services.ConversionProgress) = Nothing
+    ''' <summary>
     ''' Drops every held automation reference so the measuring software can be released. Command
     ''' lists, commands and windows are cleared first, then the part programs, and the application
     ''' goes last.

@@ -40,6 +40,8 @@ Partial Public NotInheritable Class ConversionService
             _uiBridge.SetPcdmisVisibleCheck(IWantPCDMISVisible)
 
             _uiBridge.MarkConversionStarting()
+            ' The scan steps in Procedures report through the same progress.
+            RunProgress = progress
 
             CMDs1 = PCDPP1.Commands
             CMDs2 = PCDPP2.Commands
@@ -210,6 +212,9 @@ Partial Public NotInheritable Class ConversionService
             _diagnostics.RecordInfo("Main conversion loop START - " & CMDs1.Count & " source commands")
             _diagnostics.RecordInfo("#")
 
+            ' Cmd2 still holds the last header comment; the shared tail of the first command must
+            ' not mark, redraw or report it.
+            Cmd2 = Nothing
             For CmdIndex = 1 To CMDs1.Count
 
                 '**MOVE THE CURRENT POSITION OF THE VECTOR OF COMMANDS**
@@ -1014,9 +1019,9 @@ NextComand:
             Await Task.Yield()
             Dim CompletedTime As String
             CompletedTime = Format(Now, "dd/MMM/yyyy  hh:mm")
-            ' After a For loop runs to the end, CmdIndex is one past the last index. With 250
-            ' source commands, EndRun receives 251. With no source commands it receives 1.
-            Dim completionSummary = _diagnostics.EndRun(CInt(CmdIndex), _clock.FormatElapsed(_clockRun, CurrentTime, True), CurrentTime)
+            ' After a For loop runs to the end, CmdIndex is one past the last index, so the
+            ' processed count is CmdIndex - 1: 250 for 250 source commands.
+            Dim completionSummary = _diagnostics.EndRun(CInt(CmdIndex - 1), _clock.FormatElapsed(_clockRun, CurrentTime, True), CurrentTime)
             _uiBridge.ShowCompletion(completionSummary.CompletionMessage, completionSummary.CompletionIcon)
 
             ' The finalizer runs only after a full run. Exceptions skip it.

@@ -30,16 +30,16 @@ Public NotInheritable Class StaTaskFactory
         Dim thread As New Thread(Sub()
                                      Try
                                          ' This creates the new thread's dispatcher. Installing
-                                         ' its context makes awaits inside the operation resume on
-                                         ' this same STA thread.
+                                         ' a context that posts to it makes awaits inside the
+                                         ' operation resume on this same STA thread.
                                          Dim disp = Dispatcher.CurrentDispatcher
                                          SynchronizationContext.SetSynchronizationContext(
-                                             New DispatcherSynchronizationContext(disp))
+                                             New DispatcherPostingContext(disp))
 
                                          ' The operation is queued rather than called directly, so
                                          ' it starts only once Dispatcher.Run is pumping and its
                                          ' continuations have a loop to run on.
-                                         disp.BeginInvoke(
+                                         disp.BeginInvoke(DispatcherPriority.Normal, New Action(
                                              Sub()
                                                  Dim innerTask As Task = Nothing
                                                  Try
@@ -76,7 +76,7 @@ Public NotInheritable Class StaTaskFactory
                                                                             End Try
                                                                         End Sub,
                                                                         TaskScheduler.FromCurrentSynchronizationContext())
-                                             End Sub)
+                                             End Sub))
 
                                          Dispatcher.Run()
                                      Catch ex As Exception
@@ -98,6 +98,37 @@ Public NotInheritable Class StaTaskFactory
 
         Return tcs.Task
     End Function
+
+    ''' <summary>
+    ''' Posts to the dispatcher with the dispatcher calls Mono's WindowsBase has: there,
+    ''' DispatcherSynchronizationContext's constructor and BeginInvoke(Delegate, Object()) throw
+    ''' NotImplementedException.
+    ''' </summary>
+    Private NotInheritable Class DispatcherPostingContext
+        Inherits SynchronizationContext
+
+        Private ReadOnly _dispatcher As Dispatcher
+
+        Public Sub New(dispatcher As Dispatcher)
+            _dispatcher = dispatcher
+        End Sub
+
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            _dispatcher.BeginInvoke(DispatcherPriority.Normal, New Action(Sub() d(state)))
+        End Sub
+
+        Public Overrides Sub Send(d As SendOrPostCallback, state As Object)
+            If _dispatcher.CheckAccess() Then
+                d(state)
+            Else
+                _dispatcher.Invoke(DispatcherPriority.Send, New Action(Sub() d(state)))
+            End If
+        End Sub
+
+        Public Overrides Function CreateCopy() As SynchronizationContext
+            Return Me
+        End Function
+    End Class
 
 End Class
 End Namespace
