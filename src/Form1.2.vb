@@ -81,17 +81,19 @@ Partial Friend Class Form1
                     Dim value = AppWindowView.IsPartialConversion
                     If CheckBox3.Checked <> value Then CheckBox3.Checked = value
 
+                ' Check1, Check6 and Check7 are handled on CheckStateChanged, which Mono raises
+                ' only when CheckState is set, not Checked.
                 Case "IsPCDMISVisible"
                     Dim value = AppWindowView.IsPCDMISVisible
-                    If Check1.Checked <> value Then Check1.Checked = value
+                    If Check1.Checked <> value Then Check1.CheckState = If(value, CheckState.Checked, CheckState.Unchecked)
 
                 Case "IsConvertEdgePoints"
                     Dim value = AppWindowView.IsConvertEdgePoints
-                    If Check6.Checked <> value Then Check6.Checked = value
+                    If Check6.Checked <> value Then Check6.CheckState = If(value, CheckState.Checked, CheckState.Unchecked)
 
                 Case "IsClipAutoEnabled"
                     Dim value = AppWindowView.IsClipAutoEnabled
-                    If Check7.Checked <> value Then Check7.Checked = value
+                    If Check7.Checked <> value Then Check7.CheckState = If(value, CheckState.Checked, CheckState.Unchecked)
 
                 Case "IsConversionMode1"
                     Dim value = AppWindowView.IsConversionMode1
@@ -212,6 +214,8 @@ Partial Friend Class Form1
             ' An empty combo text is pushed as well, so clearing ComboBox2 clears
             ' SelectedProbeArm2.
             If AppWindowView.SelectedProbeArm2 <> value Then AppWindowView.SelectedProbeArm2 = value
+            ' The arm 2 checks run on the value just mirrored.
+            ComboBox2_SelectedIndexChanged()
         Catch ex As System.Exception
         End Try
     End Sub

@@ -420,7 +420,7 @@ Partial Friend Class Form1
              End Sub,
              Sub()
                  MsgBox(Models.Localization.LocalizedResource.Lookup("MsgBox_MissingCloudLabel"), MsgBoxStyle.Exclamation)
-                 Check1.Checked = True
+                 Check1.CheckState = CheckState.Checked
              End Sub,
              Sub(header, message) MessageBox.Show(message, header, MessageBoxButtons.OK, MessageBoxIcon.Exclamation))
 

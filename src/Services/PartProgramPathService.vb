@@ -20,8 +20,9 @@ Public NotInheritable Class PartProgramPathService
         Dim laserMode1 As String = base & "_Laser_Mode_1.PRG"
         Dim laserMode2 As String = base & "_Laser_Mode_2.PRG"
 
-        ' The log file lives in the source directory (kept with its trailing '\').
-        Dim lastBackslash As Integer = base.LastIndexOf("\"c)
+        ' The log file lives in the source directory (kept with its trailing '\', or '/' where
+        ' paths use it).
+        Dim lastBackslash As Integer = base.LastIndexOfAny({"\"c, "/"c})
         ' With no backslash, the log name has no directory and resolves against the current
         ' directory.
         Dim dir As String = If(lastBackslash >= 0, base.Substring(0, lastBackslash + 1), String.Empty)
