@@ -404,8 +404,8 @@ Namespace Services
                 End If
                 If CmdIter.Type = PCDLRN.OBTYPE.PCD_TIP_COMMAND Then
 
-                    If Not PortableConversion Then CmdIter.ID = "T1A0B0"
-                    If PortableConversion Then CmdIter.ID = "TIP1"
+                    If Not PortableConversion Then CmdIter.ActiveTipCommand.TipID = "T1A0B0"
+                    If PortableConversion Then CmdIter.ActiveTipCommand.TipID = "TIP1"
                 End If
                 CmdIter.ReDraw()
             Next
