@@ -418,7 +418,7 @@ Partial Friend Class Form1
 
         Dim ProbeFileName1 = If(AppWindowView?.SelectedProbeArm1, String.Empty), ProbeFileName2 = If(AppWindowView?.SelectedProbeArm2, String.Empty)
 
-        If ProbeFileName1 <> "" And ProbeFileName2 <> "" Then ProbeFilesOK = True Else ProbeFilesOK = True
+        If ProbeFileName1 <> "" And ProbeFileName2 <> "" Then ProbeFilesOK = True Else ProbeFilesOK = False
         If ProbeFileName2 <> "" Then
             ProbeFileArm2_OK = True
             _probeStatusBlinker.Stop(ProbeBlinkTarget.Arm2)
