@@ -152,7 +152,6 @@ Partial Friend Class Form1
             Return
         End If
         Check1.CheckState = If(wantVisible, CheckState.Checked, CheckState.Unchecked)
-        Check1.Checked = wantVisible
     End Sub
 
     ''' <summary>
