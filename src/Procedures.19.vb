@@ -115,8 +115,8 @@ Partial Module Procedures
             RetVal = Cmd2.PutText("2", CType(75, PCDLRN.ENUM_FIELD_TYPES), 0)
             RetVal = Cmd2.PutText("3.5", CType(36, PCDLRN.ENUM_FIELD_TYPES), 0)
         Else
-            ' CStr formats with the current culture, so a value such as 3.5 may be written as
-            ' "3,5".
+            ' CStr formats with the current culture, whose decimal separator
+            ' ChangeRegionalSettings makes a point, so 3.5 is written as "3.5".
             RetVal = Cmd2.PutText(CStr(HCEdgePoints), CType(899, PCDLRN.ENUM_FIELD_TYPES), 0)
             RetVal = Cmd2.PutText(CStr(VCEdgePoints), CType(900, PCDLRN.ENUM_FIELD_TYPES), 0)
 
