@@ -19,13 +19,11 @@ Public Class PCDMISService
     Public Function IsRunning(ByRef process As System.Diagnostics.Process) As Boolean
         ' Check if any process with the specified name exists and return it if found
         process = Nothing
-        ' Returns the first process named PCDLRN, matched case-insensitively. Any further
-        ' instances are not reported.
-        For Each pr In System.Diagnostics.Process.GetProcesses()
-            If String.Equals(pr.ProcessName, PcdmisProcessName, StringComparison.OrdinalIgnoreCase) Then
-                process = pr
-                Return True
-            End If
+        ' Returns the first process named PCDLRN, matched case-insensitively; the names of other
+        ' processes are not read. Any further instances are not reported.
+        For Each pr In System.Diagnostics.Process.GetProcessesByName(PcdmisProcessName)
+            process = pr
+            Return True
         Next
         Return False
     End Function
