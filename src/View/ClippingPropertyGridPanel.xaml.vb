@@ -27,6 +27,9 @@ Namespace View
     Private Sub OnLoaded(sender As Object, e As RoutedEventArgs)
       ' Language change subscribers: refresh visible strings (section labels as well).
       AddHandler LanguageManager.LanguageChanged, AddressOf OnLanguageChanged
+      ' The window applies the saved language before this panel is loaded, so the grid is
+      ' brought to the current language here once.
+      OnLanguageChanged(Me, LanguageManager.Current)
     End Sub
     Private Sub OnUnloaded(sender As Object, e As RoutedEventArgs)
       RemoveHandler LanguageManager.LanguageChanged, AddressOf OnLanguageChanged

@@ -11,11 +11,11 @@ Namespace Models.Localization
         Inherits CategoryAttribute
 
         ''' <summary>
-        ''' These are private fields of CategoryAttribute found by name. If they are not found, both
-        ''' are Nothing and ResetLocalizationCache changes nothing.
+        ''' These are private fields of CategoryAttribute found by name (their .NET Framework names).
+        ''' If they are not found, both are Nothing and ResetLocalizationCache changes nothing.
         ''' </summary>
-        Private Shared ReadOnly LocalizedField As FieldInfo = GetType(CategoryAttribute).GetField("_localized", BindingFlags.Instance Or BindingFlags.NonPublic)
-        Private Shared ReadOnly CategoryValueField As FieldInfo = GetType(CategoryAttribute).GetField("_categoryValue", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Private Shared ReadOnly LocalizedField As FieldInfo = GetType(CategoryAttribute).GetField("localized", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Private Shared ReadOnly CategoryValueField As FieldInfo = GetType(CategoryAttribute).GetField("categoryValue", BindingFlags.Instance Or BindingFlags.NonPublic)
 
         Private ReadOnly _resourceKey As String
 
