@@ -62,8 +62,10 @@ Namespace View
       ' Errors here are swallowed: a failed reset keeps old category text but never blocks the
       ' language switch.
       Try
-        For Each property_info As PropertyInfo In target.GetType().GetProperties()
-          Dim attributes As Object() = property_info.GetCustomAttributes(GetType(LocalizedCategoryAttribute), True)
+        ' The attributes TypeDescriptor holds, not new copies from reflection: it hands the same
+        ' instances to the descriptors it rebuilds after Refresh.
+        For Each property_descriptor As PropertyDescriptor In TypeDescriptor.GetProperties(target)
+          Dim attributes As Object() = property_descriptor.Attributes.OfType(Of LocalizedCategoryAttribute)().ToArray()
           Dim index As Integer = 0
           Do While index < attributes.Length
             Dim category_attribute As LocalizedCategoryAttribute = TryCast(attributes(index), LocalizedCategoryAttribute)
