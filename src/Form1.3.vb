@@ -120,8 +120,8 @@ Partial Friend Class Form1
 
         TextBox1.Text = "2"
         TextBox2.Text = "3"
-        TextBox3.Text = "3"
-        TextBox4.Text = "1"
+        TextBox3.Text = "2.5"
+        TextBox4.Text = "1.5"
         TextBox10.Text = "3.5"
         TextBox9.Text = "2"
         TextBox6.Text = "2.5"

@@ -130,7 +130,7 @@ Partial Friend Class Form1
             _core.PcdmisVersionMirror.PopulateGlobals(AppWindowView)
             PCDVersionsCombobox.Visible = AppWindowView.IsPCDVersionSelectorVisible
 
-            'force uncheck then the setup will be loaded from program.ini
+            'force Check6 unchecked and Check7 (automatic clipping) checked, then the setup will be loaded from program.ini
             Check6.CheckState = CheckState.Indeterminate
             Check6.CheckState = CheckState.Unchecked
             Check7.CheckState = CheckState.Unchecked

@@ -290,8 +290,7 @@ Partial Friend Class Form1
             _probeFileDetector,
             New Services.WinFormsPartProgramSourceLoaderUiBridge(
                 Function()
-                    MsgBox(Models.Localization.LocalizedResource.Lookup("MsgBox_PcdmisCloseOpenProgramBeforeSource"), MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel)
-                    Return True
+                    Return MsgBox(Models.Localization.LocalizedResource.Lookup("MsgBox_PcdmisCloseOpenProgramBeforeSource"), MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel) <> MsgBoxResult.Cancel
                 End Function,
                 Sub(dualArm)
                     AppWindowView.IsProbeArm1Enabled = True
@@ -382,7 +381,7 @@ Partial Friend Class Form1
         Dim partProgramOpenUiBridge As Services.IPartProgramOpenUiBridge = New Services.WinFormsPartProgramOpenUiBridge(
              Function()
                  CommonDialog1Open.Filter = "PC?DMIS Partprograms | *.prg"
-                 CommonDialog1Open.ShowDialog()
+                 If CommonDialog1Open.ShowDialog() <> DialogResult.OK Then Return String.Empty
                  ' Never returns Nothing, because a null FileName becomes an empty string.
                  Return If(CommonDialog1Open.FileName, String.Empty)
              End Function,

@@ -45,11 +45,8 @@ Public NotInheritable Class PartProgramSourceLoader
     Public Function OpenSource(ppName As String, interfac As String) As Boolean Implements IPartProgramSourceLoader.OpenSource
         Trace.WriteLine("PartProgramSourceLoader.OpenSource - Entry")
 
-        ' The prompt callback asks the user to close the open program and always reports True.
-        _alreadyOpenGuard.EnsureNoPartProgramOpen(Function()
-                                                      _ui.PromptCloseAlreadyOpenProgram()
-                                                      Return True
-                                                  End Function)
+        ' The user is asked to close the open program; a cancel stops the load, which reports True.
+        If _alreadyOpenGuard.EnsureNoPartProgramOpen(AddressOf _ui.PromptCloseAlreadyOpenProgram) Then Return True
 
         ' The loaded program is taken from ActivePartProgram afterwards, not from the result of
         ' Open.

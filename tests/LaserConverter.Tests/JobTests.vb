@@ -108,6 +108,20 @@ Public Class JobTests
         End Using
     End Sub
 
+    ''' <summary>OpenPPTactileCommand while a program is open in PC-DMIS and the prompt to close it is cancelled.</summary>
+    <Fact>
+    Public Sub OpenTactileWithAProgramOpenAndTheCloseCancelledLoadsNothing()
+        Using host As New FormHost()
+            host.OpenTactile(host.WriteProgram("First.prg", FormHost.TactileStart))
+            Dim second = host.WriteProgram("Second.prg", FormHost.TactileStart)
+
+            Assert.True(Task.Run(Sub() host.OpenTactile(second)).Wait(TimeSpan.FromSeconds(10)), "The cancel was not taken")
+
+            Assert.Equal("ResetTactileOpenAfterError", host.Ui.Calls.Last())
+            Assert.Equal("First.prg", Procedures.PCDPP1.Name)
+        End Using
+    End Sub
+
     ''' <summary>ComboBox1/2: Open Laser once every arm of the program has its laser probe.</summary>
     <Theory>
     <InlineData(False, "LASER_A.PRB", "", True)>
@@ -146,6 +160,7 @@ Public Class JobTests
 
                 form.Check7.CheckState = CheckState.Checked
                 Assert.True(Procedures.ClippingParametersAuto)
+                Assert.Equal({"2.5", "1.5"}, {form.TextBox3.Text, form.TextBox4.Text})
                 form.Check7.CheckState = CheckState.Unchecked
                 Assert.False(Procedures.ClippingParametersAuto)
                 form.CheckBox1.Checked = True
