@@ -373,14 +373,13 @@ Public NotInheritable Class AppWpfHostServices
     Private Function BuildSourceLoaderUiBridge() As IPartProgramSourceLoaderUiBridge
         Return New WinFormsPartProgramSourceLoaderUiBridge(
             promptCloseAlreadyOpenProgram:=Function() As Boolean
-                                                        ShowMessage(
+                                                        Return ShowMessage(
                                                             "There can't be part programs opened in " &
                                                             "PC●DMIS to start conversion process. Please " &
                                                             "close all open programs NOW, before clicking " &
                                                             "OK in this dialog.",
                                                             Window.Title, MessageBoxImage.Warning,
-                                                            MessageBoxButton.OKCancel)
-                                                        Return True
+                                                            MessageBoxButton.OKCancel) = MessageBoxResult.OK
                                                     End Function,
             applyAfterSourceLoadedUiState:=Sub(dualArm As Boolean)
                                             ' Arm 1 is always selectable. Arm 2 is selectable only
