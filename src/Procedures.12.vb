@@ -33,7 +33,7 @@ Partial Friend Module Procedures
         RetVal = Cmd2.PutText(InVal, CType(277, PCDLRN.ENUM_FIELD_TYPES), 0)
         InVal = Cmd1.GetText(CType(278, PCDLRN.ENUM_FIELD_TYPES), 0)
         RetVal = Cmd2.PutText(InVal, CType(278, PCDLRN.ENUM_FIELD_TYPES), 0)
-        InVal = Cmd1.GetText(CType(277, PCDLRN.ENUM_FIELD_TYPES), 0)
+        InVal = Cmd1.GetText(CType(279, PCDLRN.ENUM_FIELD_TYPES), 0)
         RetVal = Cmd2.PutText(InVal, CType(279, PCDLRN.ENUM_FIELD_TYPES), 0)
         InVal = Cmd1.GetText(CType(462, PCDLRN.ENUM_FIELD_TYPES), 0)
         RetVal = Cmd2.PutText(InVal, CType(462, PCDLRN.ENUM_FIELD_TYPES), 0)

@@ -203,7 +203,6 @@ Partial Module Procedures
                     RetVal = Cmd2.PutText(Math.Round(((CDbl(InVal) * 0.75) / 2), 1), PCDLRN.ENUM_FIELD_TYPES.PCD_LSR_MINOR_AXIS, 0)
                 End If
                 RetVal = Cmd2.PutText("8", PCDLRN.ENUM_FIELD_TYPES.PCD_LSR_MAJOR_AXIS, 0)
-                RetVal = Cmd2.PutText("6", PCDLRN.ENUM_FIELD_TYPES.PCD_LSR_MINOR_AXIS, 0)
             End If
         Else
             ' Without automatic clipping the values come from the shared helpers and settings,

@@ -150,8 +150,8 @@ Partial Module Procedures
 
         For ct1 = 1 To 1000
             Await Task.Yield()
-            InVal = Cmd1.GetText(CType(3, ENUM_FIELD_TYPES), 0) : If InVal = "" Then Exit For
-            RetVal = Cmd2.PutText(InVal, CType(3, ENUM_FIELD_TYPES), 0)
+            InVal = Cmd1.GetText(CType(3, ENUM_FIELD_TYPES), ct1) : If InVal = "" Then Exit For
+            RetVal = Cmd2.PutText(InVal, CType(3, ENUM_FIELD_TYPES), ct1)
         Next
 
         InVal = Cmd1.GetText(CType(621, ENUM_FIELD_TYPES), 0) : RetVal = Cmd2.PutText(InVal, CType(621, ENUM_FIELD_TYPES), 0)

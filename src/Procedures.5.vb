@@ -58,6 +58,7 @@ Partial Module Procedures
         Procedures.RetVal = Procedures.Cmd2.PutText(Procedures.InVal, ENUM_FIELD_TYPES.iFT_TEMPCOMP_ZEROTA_CURRENT, 0)
 
         Procedures.InVal = Procedures.Cmd1.GetText(ENUM_FIELD_TYPES.iFT_TEMPCOMP_ZEROTA_HISTORIC, 0)
+        Procedures.RetVal = Procedures.Cmd2.PutText(Procedures.InVal, ENUM_FIELD_TYPES.iFT_TEMPCOMP_ZEROTA_HISTORIC, 0)
         ' This warning is recorded for every temperature compensation command converted, whatever
         ' its field values.
         ConversionContext.Diagnostics.RecordWarning("TEMP COMP COMMAND FOUND. Please edit the command and select the option for Compensation Method. ")

@@ -78,7 +78,7 @@ Partial Module Procedures
             InVal = Cmd1.GetText(CType(198, ENUM_FIELD_TYPES), CInt(ct1))
             RetVal = Cmd2.PutText(InVal, CType(198, ENUM_FIELD_TYPES), CInt(ct1))
             If InVal = "" Then Exit For
-            InVal = Cmd1.GetText(CType(199, ENUM_FIELD_TYPES), 0)
+            InVal = Cmd1.GetText(CType(199, ENUM_FIELD_TYPES), CInt(ct1))
             RetVal = Cmd2.PutText(InVal, CType(199, ENUM_FIELD_TYPES), CInt(ct1))
         Next
 

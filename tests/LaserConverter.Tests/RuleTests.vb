@@ -29,6 +29,9 @@ Public NotInheritable Class ConversionRuns
         "COMMAND|505|MASTER|CON1", "FIELD|3|0|CIR1",
         "COMMAND|1000|MASTER|D1", "FIELD|3|1|CIR1",
         "COMMAND|211|MASTER|SC1",
+        "COMMAND|62|MASTER|", "FIELD|iFT_TEMPCOMP_ZEROTA_HISTORIC|0|20",
+        "COMMAND|97|MASTER|", "FIELD|198|0|F1", "FIELD|198|1|F2", "FIELD|199|0|a", "FIELD|199|1|b",
+        "COMMAND|196|MASTER|", "FIELD|277|0|x", "FIELD|279|0|z",
         "COMMAND|999|MASTER|X99",
         "COMMAND|45|MASTER|", "PROP|Speed|20"}
 
@@ -36,6 +39,7 @@ Public NotInheritable Class ConversionRuns
         "COMMAND|PCD_TIP_COMMAND|MASTER|", "FIELD|PCD_FIELD_ACTIVE_TIP|0|T2A90B0",
         "COMMAND|602|MASTER|PNT1",
         "COMMAND|612|MASTER|CIR1", "PROP|TheoDiam|50",
+        "COMMAND|616|MASTER|CYL1", "PROP|TheoDiam|30", "PROP|TheoLength|20",
         "COMMAND|45|MASTER|", "PROP|Speed|20",
         "COMMAND|150|MASTER|", "PROP|X|10"}
 
@@ -122,10 +126,14 @@ Public Class RuleTests
     <InlineData("A", "D1", 1000, "3:1=CIR1")>
     <InlineData("A", "SC1", 646, "Log=WARNING:  CMD ID =  SC1    -  SCAN converted to GENERIC FEATURE ")>
     <InlineData("A", "", 170, "Comment=COMMAND: X99   TYPE: 999   Command (999)   NOT SUPPORTED.  ;Log=NOT SUPPORTED: CMD ID = X99 -  CMD TYPE = 999 - Command (999)")>
+    <InlineData("A", "", 62, "iFT_TEMPCOMP_ZEROTA_HISTORIC:0=20")>
+    <InlineData("A", "", 97, "199:0=a;199:1=b")>
+    <InlineData("A", "", 196, "277:0=x;279:0=z")>
     <InlineData("A", "", -45, "")>
     <InlineData("B", "", -5008, "")>
     <InlineData("B", "PNT1", 271, "899:0=2;900:0=3;3:0=")>
     <InlineData("B", "CIR1", 270, "PCD_NORMAL_VECT:0=1A;PCD_LMEAS_OPTIMIZE_STR:0=OFF;PCD_LSR_MAJOR_AXIS:0=2.5")>
+    <InlineData("B", "CYL1", 279, "PCD_LSR_MAJOR_AXIS:0=8;PCD_LSR_MINOR_AXIS:0=7.5;PCD_LOLM_DIST:0=7.5")>
     <InlineData("B", "", 60, "TipID=T1A90B0")>
     <InlineData("B", "", 45, "Speed=20")>
     <InlineData("B", "", 150, "MoveX=10")>
