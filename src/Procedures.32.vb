@@ -68,7 +68,7 @@ Partial Module Procedures
                     'ADDED THIRD STEP: VECTOR ALIGNMENT
                     '*************
 
-                    AddRecallAlignmentCommandBeforeScanOnTheTop(Cmd1)
+                    Await AddRecallAlignmentCommandBeforeScanOnTheTop(Cmd1)
 
                     ' Cmd2 is taken from LastCommand right after Add. SetMasterOrSlave is awaited
                     ' only after that, once the new command exists.
@@ -242,7 +242,7 @@ Partial Module Procedures
                     ' here only for the other 214 commands, and each source scan gets exactly one
                     ' recall.
                     If (Cmd1.ID <> "") And Not ThisIsABasicScanAlone Then
-                        AddRecallAlignmentCommandBeforeScanOnTheTop(Cmd1)
+                        Await AddRecallAlignmentCommandBeforeScanOnTheTop(Cmd1)
                     End If
 
                     CMDs2.Add(CType(214, OBTYPE), True)

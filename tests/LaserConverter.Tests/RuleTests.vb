@@ -48,6 +48,7 @@ Public NotInheritable Class ConversionRuns
         "COMMAND|213|MASTER|"}
 
     Private Shared ReadOnly SourceD As String() = {
+        "COMMAND|PCD_ALIGNMENT|MASTER|A5", "PROP|InitID|A0",
         "COMMAND|211|MASTER|SC1",
         "COMMAND|214|MASTER|", "FIELD|70|0|2", "FIELD|77|1000001|0", "FIELD|7|1|1.5", "FIELD|7|2|2.5",
         "COMMAND|213|MASTER|"}
@@ -139,6 +140,7 @@ Public Class RuleTests
     <InlineData("B", "", 150, "MoveX=10")>
     <InlineData("C", "PNT_2_SCAN1", 271, "7:0=2.5;3:0=POINTCLOUD_1;Status=Converted command    SCAN1 Type: Basic scan (214)  >>>>  PNT_2_SCAN1 Type: Feature (271)")>
     <InlineData("C", "SCAN1", 596, "3:1=PNT_1_SCAN1;3:2=PNT_2_SCAN1")>
+    <InlineData("D", "", 1, "FT_ALIGNMENT:0=A0")>
     <InlineData("D", "SC1_MOTION", 211, "3:0=POINTCLOUD_1;Log=Found SCAN: SC1 - Scan (211)")>
     Public Sub EachKindOfCommandIsConverted(run As String, id As String, type As Integer, expected As String)
         _runs.Ensure(run)
