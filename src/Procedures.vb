@@ -193,47 +193,47 @@ Partial Module Procedures
 
         'PCDMIS 2014.1
         KeyToRead(5) = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\2014.1\PLUGINS\Release\32-bit"
-        KeyToOpen(5) = KeyToRead(3) & "\PluginsLocation"
+        KeyToOpen(5) = KeyToRead(5) & "\PluginsLocation"
         KeyToRead(6) = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\2014.1\PLUGINS\Release\64-bit"
-        KeyToOpen(6) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(6) = KeyToRead(6) & "\PluginsLocation"
 
         'pcdmis 2015.0
         KeyToRead(7) = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\2015.0\PLUGINS\Release\32-bit"
-        KeyToOpen(7) = KeyToRead(3) & "\PluginsLocation"
+        KeyToOpen(7) = KeyToRead(7) & "\PluginsLocation"
         KeyToRead(8) = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\2015.0\PLUGINS\Release\64-bit"
-        KeyToOpen(8) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(8) = KeyToRead(8) & "\PluginsLocation"
 
         'pcdmis 2015.1
         KeyToRead(9) = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\2015.1\PLUGINS\Release\32-bit"
-        KeyToOpen(9) = KeyToRead(3) & "\PluginsLocation"
+        KeyToOpen(9) = KeyToRead(9) & "\PluginsLocation"
         KeyToRead(10) = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\2015.1\PLUGINS\Release\64-bit"
-        KeyToOpen(10) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(10) = KeyToRead(10) & "\PluginsLocation"
 
         'pcdmis 2016.0
         KeyToRead(11) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2016.0\PLUGINS\Release\32-bit"
-        KeyToOpen(11) = KeyToRead(3) & "\PluginsLocation"
+        KeyToOpen(11) = KeyToRead(11) & "\PluginsLocation"
         KeyToRead(12) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2016.0\PLUGINS\Release\64-bit"
-        KeyToOpen(12) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(12) = KeyToRead(12) & "\PluginsLocation"
 
         'pcdmis 2017 R1
         KeyToRead(13) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2017 R1\PLUGINS\Release\32-bit"
-        KeyToOpen(13) = KeyToRead(3) & "\PluginsLocation"
+        KeyToOpen(13) = KeyToRead(13) & "\PluginsLocation"
         KeyToRead(14) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2017 R1\PLUGINS\Release\64-bit"
-        KeyToOpen(14) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(14) = KeyToRead(14) & "\PluginsLocation"
 
         'pcdmis 2017 R2
         KeyToRead(15) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2017 R2\PLUGINS\Release\32-bit"
-        KeyToOpen(15) = KeyToRead(3) & "\PluginsLocation"
+        KeyToOpen(15) = KeyToRead(15) & "\PluginsLocation"
         KeyToRead(16) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2017 R2\PLUGINS\Release\64-bit"
-        KeyToOpen(16) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(16) = KeyToRead(16) & "\PluginsLocation"
 
         'pcdmis 2018 R1
         KeyToRead(18) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2018 R1\PLUGINS\Release\64-bit"
-        KeyToOpen(18) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(18) = KeyToRead(18) & "\PluginsLocation"
 
         'pcdmis 2018 R2
         KeyToRead(19) = "SOFTWARE\Wow6432Node\Hexagon\PC-DMIS\2018 R2\PLUGINS\Release\64-bit"
-        KeyToOpen(19) = KeyToRead(4) & "\PluginsLocation"
+        KeyToOpen(19) = KeyToRead(19) & "\PluginsLocation"
 
 
     End Sub
@@ -390,7 +390,7 @@ Partial Module Procedures
         Xb = 0
         Yb = 0
         Zb = 0
-        CType(InputCmd.FeatureCommand, IFeatCmd).GetPoint(FPOINT_TYPES.FPT_IJK, FDATA_DATASET.FD_NOMINAL, Xa, Ya, Za)
+        CType(InputCmd.FeatureCommand, IFeatCmd).GetPoint(FPOINT_TYPES.ptCenter, FDATA_DATASET.FD_NOMINAL, Xa, Ya, Za)
         CType(InputCmd.FeatureCommand, IFeatCmd).GetPoint(FPOINT_TYPES.FPT_ORIENT, FDATA_DATASET.FD_NOMINAL, Xb,
                                                           Yb, Zb)
         Length = CType(InputCmd.FeatureCommand, IFeatCmd).TheoLength / 2
