@@ -45,7 +45,7 @@ Module [Registry]
     Public Const KEY_SET_VALUE As Integer = &H2
     Public Const KEY_WRITE As Integer = &H2
     Public Const KEY_EXECUTE As Integer = &H1
-    Public Const KEY_ALL_ACCESS = True
+    Public Const KEY_ALL_ACCESS As Integer = &HF003F
 
     Public Const REG_SZ = 1 ' Unicode null terminated string.
     Public Const REG_DWORD = 4 ' 32-bit number.
@@ -56,25 +56,26 @@ Module [Registry]
     Public gstrAppVersion As String
 
     ''' <summary>
-    ''' Handles are declared as 32-bit Integer and the "A" aliases marshal strings as ANSI.
+    ''' Handles and pointers are IntPtr, so they keep their size in a 64-bit process; the "A"
+    ''' aliases marshal strings as ANSI.
     ''' </summary>
-    Public Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
-    Public Declare Function RegCreateKeyEx Lib "advapi32.dll" Alias "RegCreateKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal Reserved As Integer, ByVal lpClass As String, ByVal dwOptions As Integer, ByVal samDesired As Integer, ByVal lpSecurityAttributes As Integer, ByRef phkResult As Integer, ByRef lpdwDisposition As Integer) As Integer
+    Public Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As IntPtr) As Integer
+    Public Declare Function RegCreateKeyEx Lib "advapi32.dll" Alias "RegCreateKeyExA" (ByVal hKey As IntPtr, ByVal lpSubKey As String, ByVal Reserved As Integer, ByVal lpClass As String, ByVal dwOptions As Integer, ByVal samDesired As Integer, ByVal lpSecurityAttributes As IntPtr, ByRef phkResult As IntPtr, ByRef lpdwDisposition As Integer) As Integer
     Public Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" _
-        (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
-    Public Declare Function RegQueryValueExString Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByVal lpData As String, ByRef lpcbData As Integer) As Integer
-    Public Declare Function RegQueryValueExLong Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Integer, ByRef lpcbData As Integer) As Integer
-    Public Declare Function RegQueryValueExNULL Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByVal lpData As Integer, ByRef lpcbData As Integer) As Integer
-    Public Declare Function RegSetValueExString Lib "advapi32.dll" Alias "RegSetValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByVal lpValue As String, ByVal cbData As Integer) As Integer
-    Public Declare Function RegSetValueExLong Lib "advapi32.dll" Alias "RegSetValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByRef lpValue As Integer, ByVal cbData As Integer) As Integer
+        (ByVal hKey As IntPtr, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As IntPtr) As Integer
+    Public Declare Function RegQueryValueExString Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As IntPtr, ByVal lpValueName As String, ByVal lpReserved As IntPtr, ByRef lpType As Integer, ByVal lpData As String, ByRef lpcbData As Integer) As Integer
+    Public Declare Function RegQueryValueExLong Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As IntPtr, ByVal lpValueName As String, ByVal lpReserved As IntPtr, ByRef lpType As Integer, ByRef lpData As Integer, ByRef lpcbData As Integer) As Integer
+    Public Declare Function RegQueryValueExNULL Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As IntPtr, ByVal lpValueName As String, ByVal lpReserved As IntPtr, ByRef lpType As Integer, ByVal lpData As IntPtr, ByRef lpcbData As Integer) As Integer
+    Public Declare Function RegSetValueExString Lib "advapi32.dll" Alias "RegSetValueExA" (ByVal hKey As IntPtr, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByVal lpValue As String, ByVal cbData As Integer) As Integer
+    Public Declare Function RegSetValueExLong Lib "advapi32.dll" Alias "RegSetValueExA" (ByVal hKey As IntPtr, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByRef lpValue As Integer, ByVal cbData As Integer) As Integer
 
     ' Write the code to check to see if a key exists.
 
-    Public Function RegKeyExists(ByRef hKey As Integer, ByRef sKeyPath As String) As Boolean
+    Public Function RegKeyExists(ByRef hKey As IntPtr, ByRef sKeyPath As String) As Boolean
 
         ' Return a value indicating whether the key exists.
 
-        Dim hSubKey As Integer        ' Holds the handle to an sKeyPath sub-key.
+        Dim hSubKey As IntPtr         ' Holds the handle to an sKeyPath sub-key.
 
 
         ' Try to open the sKeyPath key.
@@ -84,7 +85,7 @@ Module [Registry]
 
         ' If the function was successful, the sKeyPath exists.
 
-        If hSubKey Then
+        If hSubKey <> IntPtr.Zero Then
 
             ' If the key exists, it is true this code executes.
             ' Close the key before you exit so you do not leave an open key.
@@ -108,7 +109,7 @@ Module [Registry]
 
     'Write the code for the "Setting Values" module.
 
-    Public Function SetValueEx(ByVal hKey As Integer, ByRef sValueName As String, ByRef lType As Integer, ByRef vValue As Object) As Integer
+    Public Function SetValueEx(ByVal hKey As IntPtr, ByRef sValueName As String, ByRef lType As Integer, ByRef vValue As Object) As Integer
         ' Any lType other than REG_SZ or REG_DWORD writes nothing and returns 0.
         Dim lValue As Integer
         Dim sValue As String
@@ -133,7 +134,7 @@ Module [Registry]
 
     'Write the code for the "Reading Values" module.
 
-    Private Function QueryValueEx(ByVal lhKey As Integer, ByVal szValueName As String, ByRef vValue As Object) As Integer
+    Private Function QueryValueEx(ByVal lhKey As IntPtr, ByVal szValueName As String, ByRef vValue As Object) As Integer
         Dim cch As Integer
         Dim lrc As Integer
         Dim lType As Integer
@@ -195,7 +196,7 @@ QueryValueExError:
 
 
     Public Sub CreateNewKey(ByRef sNewKeyName As String, ByRef lPredefinedKey As Integer)
-        Dim hNewKey As Integer
+        Dim hNewKey As IntPtr
         Dim lRetVal As Integer
 
         ' Opens the key when it already exists, otherwise creates it with the non-volatile option
@@ -209,9 +210,9 @@ QueryValueExError:
     ''' <summary>
     ''' The key must already exist, because this only opens it; no return code reaches the caller.
     ''' </summary>
-    Public Sub SetKeyValue(ByVal lpParentKey As Integer, ByRef sKeyName As String, ByRef sValueName As String, ByRef vValueSetting As Object, ByRef lValueType As Integer)
+    Public Sub SetKeyValue(ByVal lpParentKey As IntPtr, ByRef sKeyName As String, ByRef sValueName As String, ByRef vValueSetting As Object, ByRef lValueType As Integer)
         Dim lRetVal As Integer              'Return value
-        Dim hKey As Integer                 'Handle of open key
+        Dim hKey As IntPtr                  'Handle of open key
 
 
         '--- Open the key, passing a handle back in hKey
@@ -231,9 +232,9 @@ QueryValueExError:
     ''' Returns a String for REG_SZ, an Integer for REG_DWORD, and Nothing when the value can't be
     ''' read or has another type.
     ''' </summary>
-    Public Function QueryValue(ByVal lpParentKey As Integer, ByRef sKeyName As String, ByRef sValueName As String) As Object
+    Public Function QueryValue(ByVal lpParentKey As IntPtr, ByRef sKeyName As String, ByRef sValueName As String) As Object
         Dim lRetVal As Integer         'Return value
-        Dim hKey As Integer            'Handle of open key
+        Dim hKey As IntPtr             'Handle of open key
         Dim vValue As Object = Nothing 'Setting of queried value
 
 
