@@ -585,7 +585,7 @@ Namespace Services
                 System.Windows.Forms.Application.DoEvents()
             Next
 
-            If PartialConversion = False Then
+            If PortableConversion = False Then
                 PCDPP2.Commands.Add(PCDLRN.OBTYPE.PCD_DEFINE_ACCELERATION_COMMAND, True)
                 CmdNew = PCDPP2.Commands.LastCommand
                 RetVal = CmdNew.PutText("150", PCDLRN.ENUM_FIELD_TYPES.PCD_FIELD_ACCELERATION)

@@ -226,7 +226,9 @@ Public Class JobTests
             host.PartProgramOpen.OpenLaser()
             host.StartConversion()
 
-            Dim ids = FormHost.CommandsOf(FormHost.OpenProgram(Procedures.LaserPPNameMode1)).Select(Function(c) c.ID).ToList()
+            Dim commands = FormHost.CommandsOf(FormHost.OpenProgram(Procedures.LaserPPNameMode1))
+            Dim ids = commands.Select(Function(c) c.ID).ToList()
+            Assert.Equal("150", commands.Single(Function(c) c.Type = PCDLRN.OBTYPE.PCD_DEFINE_ACCELERATION_COMMAND).GetText(PCDLRN.ENUM_FIELD_TYPES.PCD_FIELD_ACCELERATION))
             Assert.Equal(1, ids.Where(Function(id) id = "C0").Count())
             Assert.Equal(1, ids.Where(Function(id) id = "C1").Count())
             Assert.True(ids.IndexOf("CONV_START") < ids.IndexOf("C1"))
