@@ -70,7 +70,7 @@ Namespace Services
         ''' </summary>
         ''' <param name="ppName">Name of the laser part program to be created</param>
         ''' <param name="interfac">Laser interface type</param>
-        ''' <returns>True if the part program already exists, False otherwise</returns>
+        ''' <returns>True if the part program already exists or an automation call failed, False otherwise</returns>
         Public Function OpenFull(ByVal ppName As String, ByVal interfac As String) As Boolean Implements IPartProgramDestinationLoader.OpenFull
             Trace.WriteLine("PartProgramDestinationLoader.OpenFull - Entry")
 
@@ -335,9 +335,10 @@ Namespace Services
                 ResetProgress()
 
             Catch exp As Exception
-                ' A caught error is reported to the UI, and the function then falls through to
-                ' return False, the same value as success.
+                ' A caught error is reported to the UI and returns True, so the caller does not go
+                ' on with a half-built program.
                 _ui.ShowLoaderError("Form1 - OpenPartProgram2FullConversion()", exp.Message)
+                Return True
             End Try
 
             Trace.WriteLine("PartProgramDestinationLoader.OpenFull - Done")
