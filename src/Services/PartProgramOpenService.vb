@@ -121,9 +121,9 @@ Public NotInheritable Class PartProgramOpenService
                 End If
             End If
 
-            ' Stays False when the conversion type is neither 1 nor 2, so neither conversion
-            ' callback runs.
-            Dim result As Boolean = False
+            ' Stays True (failure) when the conversion type is neither 1 nor 2, so neither
+            ' conversion callback runs.
+            Dim result As Boolean = True
 
             ' LASER CONVERSION MODES 1 AND 2 FULL CONVERSION
             If (Procedures.GlobalConversionType = 1) AndAlso (Not Procedures.PartialConversion) Then
