@@ -75,10 +75,11 @@ Public Class Settings
         Dim xs As New XmlSerializer(GetType(Settings))
         ' Overwrites any existing file. Exceptions here reach the caller, unlike in
         ' XmlDeserialize.
-        Dim writer As New StreamWriter(Dateiname)
-        xs.Serialize(writer, Me)
-        writer.Flush()
-        writer.Close()
+        Using writer As New StreamWriter(Dateiname)
+            xs.Serialize(writer, Me)
+            writer.Flush()
+            writer.Close()
+        End Using
     End Sub
 
     ''' <summary>
