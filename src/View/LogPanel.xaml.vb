@@ -92,12 +92,12 @@ Namespace View
                 scroller.ScrollToEnd()
               End If
             End If
+            ' The offset advances only after a completed read, to where the read ended, which is
+            ' past the sampled Length when the logger wrote more meanwhile. An exception before
+            ' this point leaves it unchanged, so the next tick retries.
+            _lastLength = stream1.Position
           End Using
         End Using
-
-        ' The offset advances only after a completed read. An exception before this point leaves
-        ' it unchanged, so the next tick retries.
-        _lastLength = file_info.Length
       Catch
       End Try
     End Sub
