@@ -85,7 +85,8 @@ Public NotInheritable Class WpfConversionUiBridge
     ''' shows OK. A style with none of the tested bits, such as OkOnly, shows Information.
     ''' </summary>
     Private Shared Function MapIcon(style As MsgBoxStyle) As MessageBoxImage
-        If (style And MsgBoxStyle.Critical) = MsgBoxStyle.Critical Then
+        ' Exclamation (48) includes the Critical bit (16), so only 16 alone within those bits is Critical.
+        If (style And MsgBoxStyle.Exclamation) = MsgBoxStyle.Critical Then
             Return MessageBoxImage.Error
         ElseIf (style And MsgBoxStyle.Exclamation) = MsgBoxStyle.Exclamation Then
             Return MessageBoxImage.Warning
