@@ -92,7 +92,7 @@ Public Class Settings
         Dim reader As StreamReader = Nothing
         Try
             If [String].IsNullOrEmpty(Dateiname) Then
-                Return If(result, DirectCast(Nothing, Settings))
+                Return result
             End If
             Dim type As Type = GetType(Settings)
             Dim _type As String = type.FullName
