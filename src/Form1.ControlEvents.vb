@@ -606,7 +606,6 @@ Partial Friend Class Form1
             ' Retrieve the combo and the desired value
             Dim combo = TryCast(sender, ComboBox)
             If combo IsNot Nothing Then
-                Dim str As String = combo.Text ' from the selected index
                 ' The view model receives the combo text, not its index.
                 AppWindowView.SettingsView.SelectedPCDVersion = combo.Text
             End If

@@ -95,7 +95,6 @@ Public Class Settings
                 Return result
             End If
             Dim type As Type = GetType(Settings)
-            Dim _type As String = type.FullName
             xs = New XmlSerializer(type)
             Dim fi As New FileInfo(Dateiname)
             If fi.Exists Then
