@@ -79,13 +79,13 @@ Namespace View
 
         ' ReadWrite and Delete sharing lets the logger keep writing to, or roll, the file while it
         ' is open here.
-        Using stream1 = New FileStream(_path, FileMode.Open, FileAccess.Read, FileShare.[ReadWrite] Or FileShare.Delete)
+        Using logStream = New FileStream(_path, FileMode.Open, FileAccess.Read, FileShare.[ReadWrite] Or FileShare.Delete)
           ' _lastLength is a byte offset, so only bytes added since the last read are decoded.
-          stream1.Seek(_lastLength, SeekOrigin.Begin)
-          Using reader1 = New StreamReader(stream1)
-            Dim text1 As String = reader1.ReadToEnd()
-            If Not String.IsNullOrEmpty(text1) Then
-              txtLog.AppendText(text1)
+          logStream.Seek(_lastLength, SeekOrigin.Begin)
+          Using logReader = New StreamReader(logStream)
+            Dim newText As String = logReader.ReadToEnd()
+            If Not String.IsNullOrEmpty(newText) Then
+              txtLog.AppendText(newText)
               If btnAutoScroll.IsChecked Then
                 txtLog.CaretIndex = txtLog.Text.Length
                 txtLog.ScrollToEnd()
@@ -95,7 +95,7 @@ Namespace View
             ' The offset advances only after a completed read, to where the read ended, which is
             ' past the sampled Length when the logger wrote more meanwhile. An exception before
             ' this point leaves it unchanged, so the next tick retries.
-            _lastLength = stream1.Position
+            _lastLength = logStream.Position
           End Using
         End Using
       Catch
