@@ -791,23 +791,23 @@ Partial Public Class MainWindow
 
     Private Shared Function ResolveLayoutIcon(contentId As String) As ImageSource
         If String.IsNullOrEmpty(contentId) Then Return Nothing
-        Dim relativePath As String
+        Dim packUri As String
         Select Case contentId
             Case "conversion"
-                relativePath = "pack://application:,,,/Resources/TactileToLaser.png"
+                packUri = "pack://application:,,,/Resources/TactileToLaser.png"
             Case "log"
-                relativePath = "pack://application:,,,/Resources/Logfile.png"
+                packUri = "pack://application:,,,/Resources/Logfile.png"
             Case "clipping"
-                relativePath = "pack://application:,,,/Images/Clipping.png"
+                packUri = "pack://application:,,,/Images/Clipping.png"
             Case "clippingProperties"
                 ' Both clipping panes share one icon.
-                relativePath = "pack://application:,,,/Images/Clipping.png"
+                packUri = "pack://application:,,,/Images/Clipping.png"
             Case Else
                 Return Nothing
         End Select
         Try
             Return New System.Windows.Media.Imaging.BitmapImage(
-                New Uri(relativePath, UriKind.Absolute))
+                New Uri(packUri, UriKind.Absolute))
         Catch ex As Exception
             Trace.WriteLine($"AvalonDock: ResolveLayoutIcon('{contentId}') fehlgeschlagen: {ex}")
             ' Returning Nothing leaves the pane's current icon in place.
