@@ -41,13 +41,13 @@ Namespace View
         Exit Sub
       End If
 
-      Dim t As Object = grid.SelectedObject
-      If t IsNot Nothing Then
+      Dim target As Object = grid.SelectedObject
+      If target IsNot Nothing Then
         ' The attribute caches are reset before the TypeDescriptor refresh, so the rebuilt
         ' descriptors pick up category text in the new language.
-        ResetLocalizedCategoryCache(t)
-        TypeDescriptor.Refresh(t.GetType())
-        TypeDescriptor.Refresh(t)
+        ResetLocalizedCategoryCache(target)
+        TypeDescriptor.Refresh(target.GetType())
+        TypeDescriptor.Refresh(target)
       End If
 
       ' Runs even with no selected object, so the grid's own labels still follow the language.
