@@ -65,10 +65,10 @@ Namespace View
         ' The attributes TypeDescriptor holds, not new copies from reflection: it hands the same
         ' instances to the descriptors it rebuilds after Refresh.
         For Each property_descriptor As PropertyDescriptor In TypeDescriptor.GetProperties(target)
-          Dim attributes As Object() = property_descriptor.Attributes.OfType(Of LocalizedCategoryAttribute)().ToArray()
+          Dim attributes As LocalizedCategoryAttribute() = property_descriptor.Attributes.OfType(Of LocalizedCategoryAttribute)().ToArray()
           Dim index As Integer = 0
           Do While index < attributes.Length
-            Dim category_attribute As LocalizedCategoryAttribute = TryCast(attributes(index), LocalizedCategoryAttribute)
+            Dim category_attribute As LocalizedCategoryAttribute = attributes(index)
             category_attribute?.ResetLocalizationCache()
             index += 1
           Loop
