@@ -26,7 +26,7 @@ Namespace PCDLRN
         MeasureLine = 204
         MeasurePlane = 207
         MeasureSet = 210
-        ' Scan: a basic scan alone gets "a type 211 command before the scan" (Procedures.32).
+        ' Scan: a basic scan alone gets "a type 211 command before the scan" (Procedures.ScansOnTop).
         SCAN = 211
         ' Groups: ExpandAllCollapsedGroups expands type 752; Case 752, 753 copies both.
         GROUP = 752
@@ -58,7 +58,7 @@ Namespace PCDLRN
         CMD_DWGVIEW_VWC = 5014
     End Enum
 
-    ''' <summary>Command types the code compares with Command.Type (Procedures.13).</summary>
+    ''' <summary>Command types the code compares with Command.Type (Procedures.RoundFeaturesFromMeasured).</summary>
     Public Enum ICommandType
         ' ConversionService sends Case 202, 203, 205, 206, 208, 209 to
         ' CasoRoundFeaturesFromMeasured, which tests these six members: they take those numbers,
@@ -72,7 +72,7 @@ Namespace PCDLRN
         ctLaserStud = 650
     End Enum
 
-    ''' <summary>Command types the code compares with Command.Type (Procedures.2).</summary>
+    ''' <summary>Command types the code compares with Command.Type (Procedures.Helpers).</summary>
     Public Enum PCDLRN_CMD_TYPES
         ' ConversionService Case 213 is the end-measure command that follows a scan.
         PCD_END_MEAS_STEP = 213
@@ -80,7 +80,7 @@ Namespace PCDLRN
         PCD_SCAN_CIRCLE = 652
     End Enum
 
-    ''' <summary>Machine motion command types (Procedures.7, ConversionService.2).</summary>
+    ''' <summary>Machine motion command types (Procedures.MachineMotion, ConversionService.2).</summary>
     Public Enum DMIS_CMDS
         ' Inside a scan, types 150 and 154 copy MoveCommand.XYZ, 162 copies the point and its axis
         ' text (+ "C0" with a C axis), 151 is the fourth move, 153 the rotary table move: the same
@@ -121,7 +121,7 @@ Namespace PCDLRN
 
     ''' <summary>Point kinds of FeatCmd.GetPoint/PutPoint; the code also casts 0 1 7 19 2002.</summary>
     Public Enum FPOINT_TYPES
-        ' Procedures.13 copies ptCenter then ptVector exactly as CasoContacts copies points 0 and 1.
+        ' Procedures.RoundFeaturesFromMeasured copies ptCenter then ptVector exactly as CasoContacts copies points 0 and 1.
         ptCenter = 0
         ptVector = 1
         PCDLRN_FPTFROMTARGET = 3001
@@ -137,7 +137,7 @@ Namespace PCDLRN
     ''' <summary>Data sets of FeatCmd.GetPoint/PutPoint; the code also casts 2 3 27.</summary>
     Public Enum FDATA_DATASET
         ' The nominal value goes to nominal and target and the measured one is copied alone:
-        ' pdNominal, pdTarget, pdMeasured in Procedures.13; 2, 27, 3 in CasoContacts.
+        ' pdNominal, pdTarget, pdMeasured in Procedures.RoundFeaturesFromMeasured; 2, 27, 3 in CasoContacts.
         pdNominal = 2
         pdMeasured = 3
         pdTarget = 27
@@ -179,7 +179,7 @@ Namespace PCDLRN
     ''' from these, which the code shows to be the same as a number:
     ''' PCD_FIELD_ACTIVE_TIP = 2 (PartProgramTipDetector reads field 2 of the tip exactly as the
     ''' destination loader reads PCD_FIELD_ACTIVE_TIP); FT_COMBOBOX = 136 (both close the group
-    ''' start with "NO"); INP_n_COL = n (Procedures.23 copies INP_n_COL exactly as Procedures.16
+    ''' start with "NO"); INP_n_COL = n (Procedures.PlaneLine copies INP_n_COL exactly as Procedures.BasicScanPoints
     ''' copies field n).
     ''' </summary>
     Public Enum ENUM_FIELD_TYPES
