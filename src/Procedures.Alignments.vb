@@ -35,7 +35,7 @@ Partial Module Procedures
             End If
             Cmd2.AlignmentCommand.Offset = Cmd1.AlignmentCommand.Offset
             ' LastAlignmentID takes the new command's ID, and only when the source type is 1.
-            If Cmd1.Type = CType(1, OBTYPE) Then
+            If Cmd1.Type = OBTYPE.PCD_ALIGNMENT Then
                 LastAlignmentID = Cmd2.ID
             End If
 

@@ -47,21 +47,21 @@ Partial Friend Module Procedures
     Public Async Function CasoMeasuredTorus() As Task
 
         For ct1 = 1 To 2
-            CMDs2.Add(CType(170, PCDLRN.OBTYPE), True)
+            CMDs2.Add(PCDLRN.OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, PCDLRN.ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "**"
             Await Task.Yield()
         Next
         '///////////////////////////////////////////////////////////
-        CMDs2.Add(CType(170, PCDLRN.OBTYPE), True)
+        CMDs2.Add(PCDLRN.OBTYPE.PCD_COMMENT_COMMAND, True)
         Cmd2 = CMDs2.LastCommand
         Cmd2.CommentCommand.CommentType = CType(3, PCDLRN.ENUM_PCD_COMMENT_TYPES)
         Cmd2.CommentCommand.Comment = "** TORUS  " & Cmd1.ID & "  CONVERTED TO GENERIC TORUS FEATURE"
         Await Task.Yield()
         '///////////////////////////////////////////////////////////////////////
         For ct1 = 1 To 2
-            CMDs2.Add(CType(170, PCDLRN.OBTYPE), True)
+            CMDs2.Add(PCDLRN.OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, PCDLRN.ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "**"

@@ -146,7 +146,7 @@ NextCommand:
             ' The point count is read again, now from the 214 command Cmd1 points at.
             GoTo Loopdemnuevo
         End If
-        If Cmd1.Type = 213 Or ThisIsABasicScanAlone = True Then
+        If Cmd1.Type = PCDLRN.PCDLRN_CMD_TYPES.PCD_END_MEAS_STEP Or ThisIsABasicScanAlone = True Then
             ' Cmd1 steps back one command and int1 moves with it, so the two stay in step.
             Cmd1.Prev()
             int1 = int1 - 1
@@ -169,17 +169,17 @@ NextCommand:
             Next
             ConvertingScan = False
             GoTo FinishThisConversion
-        ElseIf Cmd1.Type = 150 Or Cmd1.Type = 151 Or Cmd1.Type = 154 Or Cmd1.Type = 162 Then
+        ElseIf Cmd1.Type = PCDLRN.DMIS_CMDS.CMD_MOVE Or Cmd1.Type = PCDLRN.DMIS_CMDS.CMD_CLEARPMOVEPOINT Or Cmd1.Type = PCDLRN.DMIS_CMDS.CMD_MOVEPOINT Or Cmd1.Type = PCDLRN.DMIS_CMDS.CMD_MOVEPOINTCPLATE Then
             If ConvertMachineMotion = True Then
                 CasoMachineMovesInsideAScan(TmpoCmd)
                 CasuisticaInsideAScanWasAToolord = True
             End If
-        ElseIf Cmd1.Type = 153 Then
+        ElseIf Cmd1.Type = PCDLRN.DMIS_CMDS.CMD_MOVEROTAB Then
             If ConvertMachineMotion = True Then
                 CasoRotABInsdideAScan(TmpoCmd)
                 CasuisticaInsideAScanWasAToolord = True
             End If
-        ElseIf Cmd1.Type = CType(60, PCDLRN.OBTYPE) Then
+        ElseIf Cmd1.Type = PCDLRN.OBTYPE.PCD_TIP_COMMAND Then
             If ConvertTools = True Then
                 CasoTipAngleInsideAScan(TmpoCmd)
                 CasuisticaInsideAScanWasAToolord = True

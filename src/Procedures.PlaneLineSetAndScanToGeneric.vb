@@ -7,9 +7,9 @@ Partial Module Procedures
 
         ' Only sets these flags and never clears them, so the caller must reset them after the
         ' group is used.
-        If Cmd1.Type = 207 Then NextFeatureIsMeasPlane = True
-        If Cmd1.Type = 204 Then NextFeatureIsMeasLine = True
-        If Cmd1.Type = 210 Then NextFeatureIsMeasSET = True
+        If Cmd1.Type = PCDLRN.OBTYPE.MeasurePlane Then NextFeatureIsMeasPlane = True
+        If Cmd1.Type = PCDLRN.OBTYPE.MeasureLine Then NextFeatureIsMeasLine = True
+        If Cmd1.Type = PCDLRN.OBTYPE.MeasureSet Then NextFeatureIsMeasSET = True
 
         CMDs2.Add(PCDLRN.OBTYPE.GROUP, True)
         Cmd3 = CMDs2.LastCommand

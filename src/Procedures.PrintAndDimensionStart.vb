@@ -9,7 +9,7 @@ Partial Module Procedures
         Await Task.Yield
 
         '..................................... write 3 x comment command
-        CMDs2.Add(CType(170, OBTYPE), True)
+        CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
         ' The three comments are added first so the banner sits directly above the print command
         ' added below.
         Cmd2 = CMDs2.LastCommand
@@ -17,13 +17,13 @@ Partial Module Procedures
         Cmd2.CommentCommand.Comment = "**"
         Await Task.Yield
 
-        CMDs2.Add(CType(170, OBTYPE), True)
+        CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
         Cmd2 = CMDs2.LastCommand
         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
         Cmd2.CommentCommand.Comment = "            P  R  I N  T       C  O  M  M  A  N  D"
         Await Task.Yield
 
-        CMDs2.Add(CType(170, OBTYPE), True)
+        CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
         Cmd2 = CMDs2.LastCommand
         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
         Cmd2.CommentCommand.Comment = "**"

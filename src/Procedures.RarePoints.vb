@@ -14,7 +14,7 @@ Partial Module Procedures
         For ct1 = 1 To 2
             ' The banner is two "**" lines, the description line and two more "**" lines, in that
             ' order.
-            CMDs2.Add(170, True)
+            CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = 3
             Cmd2.CommentCommand.Comment = "**"
@@ -22,7 +22,7 @@ Partial Module Procedures
             Await Task.Yield()
         Next
 
-        CMDs2.Add(170, True)
+        CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
         Cmd2 = CMDs2.LastCommand
         Cmd2.CommentCommand.CommentType = 3
 
@@ -40,7 +40,7 @@ Partial Module Procedures
         Await Task.Yield()
 
         For ct1 = 1 To 2
-            CMDs2.Add(170, True)
+            CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = 3
             Cmd2.CommentCommand.Comment = "**"

@@ -90,28 +90,28 @@ Partial Module Procedures
             ' comment commands. Both the comments and the warning use it.
             InVal = Cmd1.GetText(CType(152, ENUM_FIELD_TYPES), 0)
             'Custom report comment--------------------
-            CMDs2.Add(CType(170, OBTYPE), True)
+            CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "**"
             Await Task.Yield()
 
             'Custom report comment--------------------
-            CMDs2.Add(CType(170, OBTYPE), True)
+            CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "      CUSTOM REPORT COMMAND. PLEASE IMPORT FROM THE OTHER PARTPROGRAM"
             Await Task.Yield()
 
             'Custom report comment--------------------
-            CMDs2.Add(CType(170, OBTYPE), True)
+            CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "      THE CUSTOM REPORT NAME ABOVE IS: " & InVal
             Await Task.Yield()
 
             'Custom report comment--------------------
-            CMDs2.Add(CType(170, OBTYPE), True)
+            CMDs2.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "**"

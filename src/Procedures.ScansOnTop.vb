@@ -63,7 +63,7 @@ Partial Module Procedures
                 ' CMDs2.LastCommand below relies on Add appending at the end of CMDs2.
                 CMDs2.InsertionPointAfter(CMDs2.LastCommand)
 
-                If Cmd1.Type = CType(211, OBTYPE) Then
+                If Cmd1.Type = OBTYPE.SCAN Then
                     '*************
                     'ADDED THIRD STEP: VECTOR ALIGNMENT
                     '*************
@@ -170,7 +170,7 @@ Partial Module Procedures
 
                         ' This block writes the same settings as the type 211 branch above. Keep
                         ' the two blocks in step when changing either one.
-                        CMDs2.Add(CType(211, OBTYPE), True)
+                        CMDs2.Add(OBTYPE.SCAN, True)
                         Cmd2 = CMDs2.LastCommand
                         Await SetMasterOrSlave()
 

@@ -302,10 +302,10 @@ Partial Module Procedures
         Dim NewMove As Command = CMDs2.CurrentCommand
         ' DoEvents keeps the form responsive between automation calls during a long conversion.
         System.Windows.Forms.Application.DoEvents()
-        If Cmd1.Type = 150 Or Cmd1.Type = 154 Then 'PC-DMIS 26XY,154XYZ moves
+        If Cmd1.Type = DMIS_CMDS.CMD_MOVE Or Cmd1.Type = DMIS_CMDS.CMD_MOVEPOINT Then 'PC-DMIS 26XY,154XYZ moves
             CType(NewMove.MoveCommand, IMoveCmd).XYZ = CType(Cmd1.MoveCommand, IMoveCmd).XYZ
         End If
-        If Cmd1.Type = 162 Then 'PC-DMIS 179 moves
+        If Cmd1.Type = DMIS_CMDS.CMD_MOVEPOINTCPLATE Then 'PC-DMIS 179 moves
             InVal = Cmd1.GetText(ENUM_FIELD_TYPES.FT_X_AXIS, 0)
             RetVal = NewMove.PutText(InVal, ENUM_FIELD_TYPES.FT_X_AXIS, 0)
             InVal = Cmd1.GetText(ENUM_FIELD_TYPES.FT_Y_AXIS, 0)
