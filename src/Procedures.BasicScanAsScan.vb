@@ -141,7 +141,7 @@ Partial Module Procedures
         ' not change the count. Text "12" gives indexes 1 to 12, and "0" or a negative count gives
         ' no iterations. Text that CLng cannot convert, such as "", throws InvalidCastException
         ' before any point is copied.
-        For ix As Long = 1 To CDbl(CLng(InVal))
+        For ix As Long = 1 To CLng(InVal)
 
             ' Each value read at index ix is written to two fields of Cmd2 at the same index,
             ' giving the copied point both its nominal and target values.

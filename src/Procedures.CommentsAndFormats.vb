@@ -15,8 +15,8 @@ Partial Module Procedures
     CMDs2.Add(Cmd1.Type, True)
     Cmd2 = CMDs2.LastCommand
     Cmd2.ID = Cmd1.ID
-    CType(Cmd2.CommentCommand, IComment).CommentType = CType(Cmd1.CommentCommand, IComment).CommentType
-    CType(Cmd2.CommentCommand, IComment).Comment = CType(Cmd1.CommentCommand, IComment).Comment
+    Cmd2.CommentCommand.CommentType = Cmd1.CommentCommand.CommentType
+    Cmd2.CommentCommand.Comment = Cmd1.CommentCommand.Comment
     InVal = Cmd1.GetText(CType(165, ENUM_FIELD_TYPES), 0) : RetVal = Cmd2.PutText(InVal, CType(165, ENUM_FIELD_TYPES), 0)
     InVal = Cmd1.GetText(CType(185, ENUM_FIELD_TYPES), 0) : RetVal = Cmd2.PutText(InVal, CType(185, ENUM_FIELD_TYPES), 0)
     InVal = Cmd1.GetText(CType(450, ENUM_FIELD_TYPES), 0) : RetVal = Cmd2.PutText(InVal, CType(450, ENUM_FIELD_TYPES), 0)

@@ -25,7 +25,7 @@ Partial Module Procedures
         Cmd2.ID = Cmd1.ID
 
         'vb cmd
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).AutoPH9 = False
+        Cmd2.FeatureCommand.AutoPH9 = False
 
         'WITH EDGE POINT vb cmd
         Await Task.Yield
@@ -66,27 +66,27 @@ Partial Module Procedures
         Await Task.Yield
 
         'Edge points
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
         ' The point read from dataset 2 is written to both datasets 2 and 27 on the new command,
         ' while dataset 3 is copied as is.
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(27, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(27, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
 
         Await Task.Yield
 
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(27, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(27, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
 
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(27, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(2, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(27, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(19, PCDLRN.FPOINT_TYPES), CType(3, PCDLRN.FDATA_DATASET), X1, Y1, Z1)
 
         InVal = Cmd1.GetText(CType(524, PCDLRN.ENUM_FIELD_TYPES), 0)
         RetVal = Cmd2.PutText(InVal, CType(524, PCDLRN.ENUM_FIELD_TYPES), 0)

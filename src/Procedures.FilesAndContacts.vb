@@ -106,7 +106,7 @@ Partial Module Procedures
             ' The prefix comes from the CmdMemory(0) ID. For example, if it is "PLN1", the third
             ' point is named "PLN1_PT_3".
             Cmd2.ID = "" & CmdMemory(0).ID & "_PT_" & HitCounter                                                                  ' establecemos el ID
-            CType(Cmd2.FeatureCommand, IFeatCmd).AutoPH9 = False
+            Cmd2.FeatureCommand.AutoPH9 = False
 
 
             Await Task.Yield()
@@ -124,17 +124,17 @@ Partial Module Procedures
             Await Task.Yield()
             ' The source point from dataset 2 is written to both datasets 2 and 27 of the new
             ' command. Dataset 3 is copied separately.
-            CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+            Cmd1.FeatureCommand.GetPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+            Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+            Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
+            Cmd1.FeatureCommand.GetPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+            Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
             Await Task.Yield()
-            CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
-            CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+            Cmd1.FeatureCommand.GetPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+            Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+            Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
+            Cmd1.FeatureCommand.GetPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+            Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
 
             InVal = Cmd1.GetText(CType(524, ENUM_FIELD_TYPES), 0)
             RetVal = Cmd2.PutText(InVal, CType(524, ENUM_FIELD_TYPES), 0)

@@ -16,15 +16,15 @@ Partial Module Procedures
         RetVal = Cmd2.PutText(InVal, CType(63, ENUM_FIELD_TYPES), 0)
         ' X1, Y1 and Z1 are shared, so each PutPoint writes whatever the GetPoint just before it
         ' read.
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
         Await Task.Yield()
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
         Await Task.Yield()
         InVal = Cmd1.GetText(CType(64, ENUM_FIELD_TYPES), 0)
         RetVal = Cmd2.PutText(InVal, CType(64, ENUM_FIELD_TYPES), 0)
@@ -55,7 +55,7 @@ Partial Module Procedures
 
         Cmd2 = CMDs2.LastCommand
         Cmd2.ID = Cmd1.ID
-        CType(Cmd2.FeatureCommand, IFeatCmd).AutoPH9 = False
+        Cmd2.FeatureCommand.AutoPH9 = False
         Await Task.Yield()
         InVal = Cmd1.GetText(CType(41, ENUM_FIELD_TYPES), 0)
         ' A thickness of "0" becomes the language's none keyword; for languages other than ES and
@@ -88,22 +88,22 @@ Partial Module Procedures
         End If
         Await Task.Yield()
 
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
         ' Reuses the dataset-2 coordinates still held in X1, Y1 and Z1, so this write must stay
         ' before the next GetPoint overwrites them.
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(0, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
 
 
 
         Await Task.Yield()
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, IFeatCmd).GetPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, IFeatCmd).PutPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(2, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(27, FDATA_DATASET), X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(CType(1, FPOINT_TYPES), CType(3, FDATA_DATASET), X1, Y1, Z1)
 
         Await Task.Yield()
         InVal = Cmd1.GetText(CType(43, ENUM_FIELD_TYPES), 0)

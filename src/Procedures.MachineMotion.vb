@@ -37,7 +37,7 @@ Partial Module Procedures
         Await Task.Yield()
         ' Plain moves and move points copy the XYZ point as a whole, not field by field.
         If Cmd1.Type = DMIS_CMDS.CMD_MOVE Or Cmd1.Type = DMIS_CMDS.CMD_MOVEPOINT Then
-            CType(Cmd2.MoveCommand, IMoveCmd).XYZ = CType(Cmd1.MoveCommand, IMoveCmd).XYZ
+            Cmd2.MoveCommand.XYZ = Cmd1.MoveCommand.XYZ
         End If
         If Cmd1.Type = DMIS_CMDS.CMD_MOVEPOINTCPLATE Then
             InVal = Cmd1.GetText(ENUM_FIELD_TYPES.FT_PM_X, 0)

@@ -22,14 +22,14 @@ Partial Module Procedures
         ' The edits below go through LastCommand, so nothing may be added to CMDs2 before they
         ' finish.
         Cmd2 = CMDs2.LastCommand
-        RetVal = Cmd2.PutText(CType(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand, PCDLRN.AlignCommand).InitID, PCDLRN.ENUM_FIELD_TYPES.FT_RECALL, 0)
-        RetVal = Cmd2.PutText(UCase(CType(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand, PCDLRN.AlignCommand).ExternalID), PCDLRN.ENUM_FIELD_TYPES.FT_MODE, 0)
+        RetVal = Cmd2.PutText(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand.InitID, PCDLRN.ENUM_FIELD_TYPES.FT_RECALL, 0)
+        RetVal = Cmd2.PutText(UCase(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand.ExternalID), PCDLRN.ENUM_FIELD_TYPES.FT_MODE, 0)
 
         Await Task.Yield()
 
         ' FT_RECALL is written again here, after the mode was set, now with the external file ID.
-        RetVal = Cmd2.PutText(UCase(CType(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand, PCDLRN.AlignCommand).ExternalFileID), PCDLRN.ENUM_FIELD_TYPES.FT_RECALL, 0)
-        RetVal = Cmd2.PutText(UCase(CType(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand, PCDLRN.AlignCommand).InitID), PCDLRN.ENUM_FIELD_TYPES.FT_ALIGNMENT, 0)
+        RetVal = Cmd2.PutText(UCase(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand.ExternalFileID), PCDLRN.ENUM_FIELD_TYPES.FT_RECALL, 0)
+        RetVal = Cmd2.PutText(UCase(CType(Cmd1.Parent, PCDLRN.Commands).CurrentAlignment.AlignmentCommand.InitID), PCDLRN.ENUM_FIELD_TYPES.FT_ALIGNMENT, 0)
 
         ' Runs only after every recall field is written.
         Await SetMasterOrSlave()

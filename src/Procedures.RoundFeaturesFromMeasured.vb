@@ -52,36 +52,36 @@ Partial Module Procedures
 
         ' The nominal center goes into both the nominal and target sets of the new feature, while
         ' the measured center is read on its own; X1, Y1 and Z1 are reused for each read.
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdTarget, X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdTarget, X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(PCDLRN.FPOINT_TYPES.ptCenter, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
 
 
         Await Task.Yield()
 
         ' Vectors follow the same pattern as the center: the nominal value fills nominal and
         ' target, and the measured value is copied separately.
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdTarget, X1, Y1, Z1)
-        CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).GetPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).PutPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdNominal, X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdTarget, X1, Y1, Z1)
+        Cmd1.FeatureCommand.GetPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
+        Cmd2.FeatureCommand.PutPoint(PCDLRN.FPOINT_TYPES.ptVector, PCDLRN.FDATA_DATASET.pdMeasured, X1, Y1, Z1)
 
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoDiam = CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).TheoDiam
-        CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).MeasDiam = CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).TheoDiam
+        Cmd2.FeatureCommand.TheoDiam = Cmd1.FeatureCommand.TheoDiam
+        Cmd2.FeatureCommand.MeasDiam = Cmd1.FeatureCommand.TheoDiam
 
 
         ' VB gives And higher precedence than Or, so this reads as CornerRadius Or (Cone And Not
         ' StudsPP); a corner radius always gets zero length, a cone only when StudsPP is off, and
         ' every other type copies the source length.
         If (Cmd1.Type = PCDLRN.ICommandType.ctLaserCornerRadius) Or (Cmd1.Type = PCDLRN.ICommandType.ctLaserCone) And StudsPP = False Then
-            CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoLength = 0
-            CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).MeasLength = 0
+            Cmd2.FeatureCommand.TheoLength = 0
+            Cmd2.FeatureCommand.MeasLength = 0
         Else
-            CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoLength = CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).TheoLength
-            CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).MeasLength = CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).TheoLength
+            Cmd2.FeatureCommand.TheoLength = Cmd1.FeatureCommand.TheoLength
+            Cmd2.FeatureCommand.MeasLength = Cmd1.FeatureCommand.TheoLength
         End If
 
         InVal = Cmd1.GetText(ENUM_FIELD_TYPES.ftFEAT_NOMINAL)
@@ -183,7 +183,7 @@ Partial Module Procedures
                 ' The source length is read here because the target length was zeroed above for
                 ' cone and corner radius; for example a length of 10 gives 10 * 0.75 / 2 = 3.75,
                 ' which Math.Round to one decimal turns into 3.8.
-                RetVal = Cmd2.PutText(Math.Round(CDbl(CType(Cmd1.FeatureCommand, PCDLRN.IFeatCmd).TheoLength) * 0.75 / 2, 1), ENUM_FIELD_TYPES.ftLASER_SCAN_INTERVAL)
+                RetVal = Cmd2.PutText(Math.Round(Cmd1.FeatureCommand.TheoLength * 0.75 / 2, 1), ENUM_FIELD_TYPES.ftLASER_SCAN_INTERVAL)
                 RetVal = Cmd2.PutText("8", ENUM_FIELD_TYPES.ftLASER_CLIPPING_SIZE)
                 RetVal = Cmd2.PutText("6", ENUM_FIELD_TYPES.ftNUM_PROBES_CIRCLE)
             End If
@@ -206,18 +206,18 @@ Partial Module Procedures
 
 
         'Calculo FeatureType:
-        If CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoDiam >= CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoLength Then
-            If CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoDiam <= 15 Then
+        If Cmd2.FeatureCommand.TheoDiam >= Cmd2.FeatureCommand.TheoLength Then
+            If Cmd2.FeatureCommand.TheoDiam <= 15 Then
                 RetVal = Cmd2.PutText("3A", ENUM_FIELD_TYPES.ftFEATURE_TYPE)
-            ElseIf CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoDiam > 15 And CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoDiam <= 45 Then
+            ElseIf Cmd2.FeatureCommand.TheoDiam > 15 And Cmd2.FeatureCommand.TheoDiam <= 45 Then
                 RetVal = Cmd2.PutText("2A", ENUM_FIELD_TYPES.ftFEATURE_TYPE)
             Else
                 RetVal = Cmd2.PutText("1A", ENUM_FIELD_TYPES.ftFEATURE_TYPE)
             End If
         Else
-            If CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoLength <= 15 Then
+            If Cmd2.FeatureCommand.TheoLength <= 15 Then
                 RetVal = Cmd2.PutText("3A", ENUM_FIELD_TYPES.ftFEATURE_TYPE)
-            ElseIf CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoLength > 15 And CType(Cmd2.FeatureCommand, PCDLRN.IFeatCmd).TheoLength <= 45 Then
+            ElseIf Cmd2.FeatureCommand.TheoLength > 15 And Cmd2.FeatureCommand.TheoLength <= 45 Then
                 RetVal = Cmd2.PutText("2A", ENUM_FIELD_TYPES.ftFEATURE_TYPE)
             Else
                 RetVal = Cmd2.PutText("1A", ENUM_FIELD_TYPES.ftFEATURE_TYPE)
@@ -242,19 +242,19 @@ Partial Module Procedures
 
             CMDs2.Add(PCDLRN.OBTYPE.otComment, 1)
             Cmd3 = CMDs2.LastCommand
-            CType(Cmd3.CommentCommand, PCDLRN.IComment).CommentType = PCDLRN.ENUM_PCD_COMMENT_TYPES.otTrailingPartProgramComment
-            CType(Cmd3.CommentCommand, PCDLRN.IComment).Comment = "**"
+            Cmd3.CommentCommand.CommentType = PCDLRN.ENUM_PCD_COMMENT_TYPES.otTrailingPartProgramComment
+            Cmd3.CommentCommand.Comment = "**"
 
             CMDs2.Add(PCDLRN.OBTYPE.otComment, 1)
             Cmd3 = CMDs2.LastCommand
-            CType(Cmd3.CommentCommand, PCDLRN.IComment).CommentType = PCDLRN.ENUM_PCD_COMMENT_TYPES.otTrailingPartProgramComment
-            CType(Cmd3.CommentCommand, PCDLRN.IComment).Comment = "CHECK IN/OUT TYPE and MEASUREMENT TYPE - " & Cmd2.ID
+            Cmd3.CommentCommand.CommentType = PCDLRN.ENUM_PCD_COMMENT_TYPES.otTrailingPartProgramComment
+            Cmd3.CommentCommand.Comment = "CHECK IN/OUT TYPE and MEASUREMENT TYPE - " & Cmd2.ID
 
 
             CMDs2.Add(PCDLRN.OBTYPE.otComment, 1)
             Cmd3 = CMDs2.LastCommand
-            CType(Cmd3.CommentCommand, PCDLRN.IComment).CommentType = PCDLRN.ENUM_PCD_COMMENT_TYPES.otTrailingPartProgramComment
-            CType(Cmd3.CommentCommand, PCDLRN.IComment).Comment = "**"
+            Cmd3.CommentCommand.CommentType = PCDLRN.ENUM_PCD_COMMENT_TYPES.otTrailingPartProgramComment
+            Cmd3.CommentCommand.Comment = "**"
 
             ' Releases the reference to the last comment command once the three comments are
             ' written.

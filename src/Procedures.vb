@@ -280,14 +280,14 @@ Partial Module Procedures
         Cmd2 = CMDs2.LastCommand
         ' An external alignment copies both its IDs and records the new command's ID. An internal
         ' one copies InitID and records that InitID instead.
-        If Not (CType(Cmd1.AlignmentCommand, IAlignCommand).ExternalID = "") Then
-            CType(Cmd2.AlignmentCommand, IAlignCommand).ExternalID = CType(Cmd1.AlignmentCommand, IAlignCommand).ExternalID
-            CType(Cmd2.AlignmentCommand, IAlignCommand).ExternalFileID = CType(Cmd1.AlignmentCommand, IAlignCommand).ExternalFileID
+        If Not (Cmd1.AlignmentCommand.ExternalID = "") Then
+            Cmd2.AlignmentCommand.ExternalID = Cmd1.AlignmentCommand.ExternalID
+            Cmd2.AlignmentCommand.ExternalFileID = Cmd1.AlignmentCommand.ExternalFileID
             LastAlignmentID = Cmd2.ID
             Exit Sub
         Else
-            CType(Cmd2.AlignmentCommand, IAlignCommand).InitID = CType(Cmd1.AlignmentCommand, IAlignCommand).InitID
-            LastAlignmentID = CType(Cmd2.AlignmentCommand, IAlignCommand).InitID
+            Cmd2.AlignmentCommand.InitID = Cmd1.AlignmentCommand.InitID
+            LastAlignmentID = Cmd2.AlignmentCommand.InitID
         End If
     End Sub
 
@@ -303,7 +303,7 @@ Partial Module Procedures
         ' DoEvents keeps the form responsive between automation calls during a long conversion.
         System.Windows.Forms.Application.DoEvents()
         If Cmd1.Type = DMIS_CMDS.CMD_MOVE Or Cmd1.Type = DMIS_CMDS.CMD_MOVEPOINT Then 'PC-DMIS 26XY,154XYZ moves
-            CType(NewMove.MoveCommand, IMoveCmd).XYZ = CType(Cmd1.MoveCommand, IMoveCmd).XYZ
+            NewMove.MoveCommand.XYZ = Cmd1.MoveCommand.XYZ
         End If
         If Cmd1.Type = DMIS_CMDS.CMD_MOVEPOINTCPLATE Then 'PC-DMIS 179 moves
             InVal = Cmd1.GetText(ENUM_FIELD_TYPES.FT_X_AXIS, 0)
@@ -390,10 +390,10 @@ Partial Module Procedures
         Xb = 0
         Yb = 0
         Zb = 0
-        CType(InputCmd.FeatureCommand, IFeatCmd).GetPoint(FPOINT_TYPES.ptCenter, FDATA_DATASET.FD_NOMINAL, Xa, Ya, Za)
-        CType(InputCmd.FeatureCommand, IFeatCmd).GetPoint(FPOINT_TYPES.FPT_ORIENT, FDATA_DATASET.FD_NOMINAL, Xb,
+        InputCmd.FeatureCommand.GetPoint(FPOINT_TYPES.ptCenter, FDATA_DATASET.FD_NOMINAL, Xa, Ya, Za)
+        InputCmd.FeatureCommand.GetPoint(FPOINT_TYPES.FPT_ORIENT, FDATA_DATASET.FD_NOMINAL, Xb,
                                                           Yb, Zb)
-        Length = CType(InputCmd.FeatureCommand, IFeatCmd).TheoLength / 2
+        Length = InputCmd.FeatureCommand.TheoLength / 2
 
         ' The first point read is used as the center and the second as the axis direction, so the
         ' two ends sit half the theoretical length either side of the center. With center
@@ -409,15 +409,15 @@ Partial Module Procedures
         Dim Distance1, Distance2, XA1, YA1, ZA1, HitXb, HitYb, HitZb As Double
         ' The hit is read in the current alignment of the parent command list, so the end points
         ' and the hit must be compared in that same system.
-        Dim H1 As PointData = CType(InputCmd.FeatureCommand, IFeatCmd).GetHit(1, FHITDATA_TYPES.FHT_PROBE_XYZ, FDATA_DATASET.FD_NOMINAL, FDATA_COORDSYS.COORD_SYS_ALIGN, CType(CType(InputCmd.Parent, Commands).CurrentAlignment, ICommand).ID, ENUM_PLANE_TYPE.PLANE_All)
-        Dim H2 As PointData = CType(InputCmd.FeatureCommand, IFeatCmd).GetHit(CType(InputCmd.FeatureCommand, IFeatCmd).NumHits, FHITDATA_TYPES.FHT_PROBE_XYZ, FDATA_DATASET.FD_NOMINAL, FDATA_COORDSYS.COORD_SYS_ALIGN, CType(CType(InputCmd.Parent, Commands).CurrentAlignment, ICommand).ID, ENUM_PLANE_TYPE.PLANE_All)
-        XA1 = CType(H1, IPoint).X
-        YA1 = CType(H1, IPoint).Y
-        ZA1 = CType(H1, IPoint).Z
+        Dim H1 As PointData = InputCmd.FeatureCommand.GetHit(1, FHITDATA_TYPES.FHT_PROBE_XYZ, FDATA_DATASET.FD_NOMINAL, FDATA_COORDSYS.COORD_SYS_ALIGN, CType(InputCmd.Parent, Commands).CurrentAlignment.ID, ENUM_PLANE_TYPE.PLANE_All)
+        Dim H2 As PointData = InputCmd.FeatureCommand.GetHit(InputCmd.FeatureCommand.NumHits, FHITDATA_TYPES.FHT_PROBE_XYZ, FDATA_DATASET.FD_NOMINAL, FDATA_COORDSYS.COORD_SYS_ALIGN, CType(InputCmd.Parent, Commands).CurrentAlignment.ID, ENUM_PLANE_TYPE.PLANE_All)
+        XA1 = H1.X
+        YA1 = H1.Y
+        ZA1 = H1.Z
 
-        HitXb = CType(H2, IPoint).X
-        HitYb = CType(H2, IPoint).Y
-        HitZb = CType(H2, IPoint).Z
+        HitXb = H2.X
+        HitYb = H2.Y
+        HitZb = H2.Z
 
         Distance1 = Math.Sqrt((NewX1 - XA1) ^ 2 + (NewY1 - YA1) ^ 2 + (NewZ1 - ZA1) ^ 2)
         Distance2 = Math.Sqrt((NewX2 - XA1) ^ 2 + (NewY2 - YA1) ^ 2 + (NewZ2 - ZA1) ^ 2)
