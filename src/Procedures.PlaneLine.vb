@@ -29,12 +29,11 @@ Partial Module Procedures
 
         ' Yields so the current context can run queued work between bursts of automation calls.
         Await Task.Yield()
-        Dim lastSegment = MaxValInt
 
         ct1 = 1
         ' Segments use slots 1 to MaxValInt of CmdMemory, so it needs at least MaxValInt + 1
         ' entries. A count of zero or less creates no segment.
-        While ct1 <= lastSegment
+        While ct1 <= MaxValInt
             CMDs2.Add(OBTYPE.CMD_DWGVIEW_PL3D, True)
             Cmd2 = CMDs2.CurrentCommand
             ' CmdMemory(0) must already hold the source command. Segment IDs are its ID plus the
@@ -161,10 +160,9 @@ Partial Module Procedures
         If RetVal = False Then RetVal = Cmd2.PutText("D3", ENUM_FIELD_TYPES.INP_131_COL, 0)
 
         Await Task.Yield()
-        Dim MaxVal1 = MaxValInt
 
         ct1 = 1
-        While ct1 <= MaxVal1
+        While ct1 <= MaxValInt
             RetVal = Cmd2.PutText(CmdMemory(ct1).ID, ENUM_FIELD_TYPES.INP_3_COL, ct1)
             CmdMemory(ct1) = Nothing
 
@@ -178,11 +176,9 @@ Partial Module Procedures
         CMD_Start_GRP.ReDraw()
         CMD_Start_GRP = Nothing
 
-        MaxVal1 = MaxValInt
-
         ' Starts at 0, so the source command's slot is cleared too.
         ct1 = 0
-        While ct1 <= MaxVal1
+        While ct1 <= MaxValInt
             CmdMemory(ct1) = Nothing
             ct1 += 1
         End While

@@ -32,10 +32,7 @@ Partial Module Procedures
 
         ' The loop bound is read once before the loop. Slots run from 1 to the count, and a count
         ' of 0 converts nothing.
-        Dim XCounter As Long = ScanCommandCounter
-
-
-        For ct1 = 1 To XCounter
+        For ct1 = 1 To ScanCommandCounter
 
             ' The flag is reset for every slot so that one command's basic-scan state never
             ' carries over to the next.
