@@ -124,7 +124,7 @@ Partial Module Procedures
 
         Await Task.Yield()
 
-        Global.LaserConverter.Services.ConversionContext.Diagnostics.RecordWarning("WARNING:  CMD ID =  " & Cmd1.ID & "    -  SCAN converted to GENERIC FEATURE ")
+        Services.ConversionContext.Diagnostics.RecordWarning("WARNING:  CMD ID =  " & Cmd1.ID & "    -  SCAN converted to GENERIC FEATURE ")
 
     End Function
 
