@@ -68,19 +68,19 @@ Partial Module Procedures
         'mtt_Sequential_Group_String =133 HexID=(8500)
         'mtt_User_Text_String =134 HexID=(8600)
 
-        CT1 = 1
+        ct1 = 1
         Do
-            InVal = Cmd1.GetText(CType(133, ENUM_FIELD_TYPES), CInt(CT1))
+            InVal = Cmd1.GetText(CType(133, ENUM_FIELD_TYPES), CInt(ct1))
             ' An empty group string marks the end of the list, so a group whose text is blank
             ' stops the copy there. Indexes start at 1, and 1000 caps the loop.
             If InVal = "" Then Exit Do
-            RetVal = Cmd2.PutText(InVal, CType(133, ENUM_FIELD_TYPES), CInt(CT1))
-            InVal = Cmd1.GetText(CType(134, ENUM_FIELD_TYPES), CInt(CT1))
-            RetVal = Cmd2.PutText(InVal, CType(134, ENUM_FIELD_TYPES), CInt(CT1))
+            RetVal = Cmd2.PutText(InVal, CType(133, ENUM_FIELD_TYPES), CInt(ct1))
+            InVal = Cmd1.GetText(CType(134, ENUM_FIELD_TYPES), CInt(ct1))
+            RetVal = Cmd2.PutText(InVal, CType(134, ENUM_FIELD_TYPES), CInt(ct1))
             ' Yielding between groups keeps a long copy from holding the caller's thread.
             Await Task.Yield()
-            CT1 += 1
-            If CT1 > 1000 Then Exit Do
+            ct1 += 1
+            If ct1 > 1000 Then Exit Do
         Loop
 
         ' A custom report cannot be copied. Four comments are added after the new command so that
