@@ -59,7 +59,7 @@ Partial Module Procedures
 
                 RetVal = Cmd2.PutText(InVal, CType(248, ENUM_FIELD_TYPES), CInt(ct1))
 
-                ct1 = (ct1 + 1)
+                ct1 = ct1 + 1
 
             Else
 

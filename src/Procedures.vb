@@ -241,7 +241,7 @@ Partial Module Procedures
     ''' Sets ErrorCloudLabel to True when the source program has no command labelled CLOUD.
     ''' </summary>
     Public Sub VerifyCloudLabel(ByRef ErrorCloudLabel As Boolean)
-        Dim MethodName As String = $"{ConstClassName} - {"VerifyCloudLabel"}"
+        Dim MethodName As String = $"{ConstClassName} - {NameOf(VerifyCloudLabel)}"
         Try
             ' This is cleared before the lookup, so if the lookup throws the flag stays False and
             ' only the warning box is shown.
