@@ -80,7 +80,7 @@ Namespace PCDLRN
         PCD_SCAN_CIRCLE = 652
     End Enum
 
-    ''' <summary>Machine motion command types (Procedures.MachineMotion, ConversionService.2).</summary>
+    ''' <summary>Machine motion command types (Procedures.MachineMotion, ConversionService.EntryPoints).</summary>
     Public Enum DMIS_CMDS
         ' Inside a scan, types 150 and 154 copy MoveCommand.XYZ, 162 copies the point and its axis
         ' text (+ "C0" with a C axis), 151 is the fourth move, 153 the rotary table move: the same
