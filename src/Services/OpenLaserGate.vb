@@ -20,11 +20,11 @@ Namespace Services
             ' all flags untouched; it never resets them to False.
             If (PCDPP1 Is Nothing) Then Return
 
-            Dim a1 As String = If(vm.SelectedProbeArm1, String.Empty)
-            Dim a2 As String = If(vm.SelectedProbeArm2, String.Empty)
+            Dim selectedProbeArm1 As String = If(vm.SelectedProbeArm1, String.Empty)
+            Dim selectedProbeArm2 As String = If(vm.SelectedProbeArm2, String.Empty)
 
-            If (String.IsNullOrEmpty(a1)) Then Return
-            If (DualArmMode AndAlso String.IsNullOrEmpty(a2)) Then Return
+            If (String.IsNullOrEmpty(selectedProbeArm1)) Then Return
+            If (DualArmMode AndAlso String.IsNullOrEmpty(selectedProbeArm2)) Then Return
 
             ProbeFilesOK = True
             ProbeFileArm1_OK = True
@@ -42,8 +42,8 @@ Namespace Services
             End If
 
             ' In single-arm mode the second name is stored as given, possibly empty.
-            ProbeFileNameArm1 = a1
-            ProbeFileNameArm2 = a2
+            ProbeFileNameArm1 = selectedProbeArm1
+            ProbeFileNameArm2 = selectedProbeArm2
         End Sub
 
     End Module
