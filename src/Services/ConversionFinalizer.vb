@@ -41,8 +41,8 @@ Public NotInheritable Class ConversionFinalizer
 
         ' The empty Finally catches nothing, so a shell failure propagates to the caller.
         Try
-            Dim logFile As Object = CreateObject("shell.application")
-            logFile.ShellExecute(logPath, "", "", "open", 1)
+            Dim shellApplication As Object = CreateObject("shell.application")
+            shellApplication.ShellExecute(logPath, "", "", "open", 1)
         Finally
         End Try
     End Sub
