@@ -64,11 +64,11 @@ Partial Public NotInheritable Class ConversionService
             ' The same pattern follows each command.
             Await Task.Yield()
 
-            Dim _clockRun = _clock.BeginRun()
+            Dim runContext = _clock.BeginRun()
             ' The run context is cleared in Finally, so it is set only while a run is in progress.
-            _currentRunContext = _clockRun
-            StartTime = _clockRun.FormattedStartTime
-            progress?.Report(New ConversionProgress() With {.StartTimeText = _clockRun.StartTimeLabel})
+            _currentRunContext = runContext
+            StartTime = runContext.FormattedStartTime
+            progress?.Report(New ConversionProgress() With {.StartTimeText = runContext.StartTimeLabel})
 
             ' Conversion types other than 1 and 2 write an empty program name to the log header.
             Dim LaserPPName As String = If(GlobalConversionType = 1, LaserPPNameMode1, If(GlobalConversionType = 2, LaserPPNameMode2, String.Empty))
@@ -245,7 +245,7 @@ Partial Public NotInheritable Class ConversionService
                         CurrentTime = Now
                         progress?.Report(New ConversionProgress() With {
                             .Percent = percent,
-                            .ElapsedText = LocalizedResource.LookupFormat("Status_Elapsed_Format", "Elapsed time: {0}", _clock.FormatElapsed(_clockRun, CurrentTime, False))
+                            .ElapsedText = LocalizedResource.LookupFormat("Status_Elapsed_Format", "Elapsed time: {0}", _clock.FormatElapsed(runContext, CurrentTime, False))
                         })
                         Await Task.Yield()
                         _uiBridge.TickElapsedDisplay()
@@ -988,7 +988,7 @@ NextComand:
                     .Percent = percentDone,
                     .ProgressText = LocalizedResource.LookupFormat("Status_Progress_Format", "{0} % done.", percentDone),
                     .StatusText = statusText,
-                    .ElapsedText = LocalizedResource.LookupFormat("Status_Elapsed_Format", "Elapsed time: {0}", _clock.FormatElapsed(_clockRun, CurrentTime, False))
+                    .ElapsedText = LocalizedResource.LookupFormat("Status_Elapsed_Format", "Elapsed time: {0}", _clock.FormatElapsed(runContext, CurrentTime, False))
                 })
                 percent = percentDone
                 If Not String.IsNullOrEmpty(statusText) Then
@@ -1021,7 +1021,7 @@ NextComand:
             CompletedTime = Format(Now, "dd/MMM/yyyy  hh:mm")
             ' After a For loop runs to the end, CmdIndex is one past the last index, so the
             ' processed count is CmdIndex - 1: 250 for 250 source commands.
-            Dim completionSummary = _diagnostics.EndRun(CInt(CmdIndex - 1), _clock.FormatElapsed(_clockRun, CurrentTime, True), CurrentTime)
+            Dim completionSummary = _diagnostics.EndRun(CInt(CmdIndex - 1), _clock.FormatElapsed(runContext, CurrentTime, True), CurrentTime)
             _uiBridge.ShowCompletion(completionSummary.CompletionMessage, completionSummary.CompletionIcon)
 
             ' The finalizer runs only after a full run. Exceptions skip it.
