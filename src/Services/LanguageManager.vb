@@ -141,20 +141,20 @@ Namespace Services
 
         Private Function IsCultureDictionaryUri(ByVal uri As Uri) As Boolean
             If uri Is Nothing Then Return False
-            Dim str As String = uri.ToString()
+            Dim uriText As String = uri.ToString()
             ' The base file name also contains the marker, so it is excluded by URI equality.
-            Return str.IndexOf("/Resources/Strings/Localization/TactileToLaser_Dyna.", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso Not uri.Equals(BaseUri)
+            Return uriText.IndexOf("/Resources/Strings/Localization/TactileToLaser_Dyna.", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso Not uri.Equals(BaseUri)
         End Function
 
         Private Function GetShortNameFromUri(ByVal uri As Uri) As String
-            Dim str As String = uri.ToString()
+            Dim uriText As String = uri.ToString()
             Dim marker As String = "TactileToLaser_Dyna."
-            Dim idx = str.IndexOf(marker, StringComparison.OrdinalIgnoreCase)
+            Dim idx = uriText.IndexOf(marker, StringComparison.OrdinalIgnoreCase)
             If idx < 0 Then Return String.Empty
             ' For ".../TactileToLaser_Dyna.cs.xaml" the rest is "cs.xaml" and the result is "cs";
             ' the base ".xaml" has no second dot and yields an empty string.
             Dim start = idx + marker.Length
-            Dim rest = str.Substring(start)
+            Dim rest = uriText.Substring(start)
             Dim dot = rest.IndexOf("."c)
             If dot <= 0 Then Return String.Empty
             Return rest.Substring(0, dot).ToLowerInvariant()
