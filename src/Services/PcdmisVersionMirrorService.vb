@@ -17,8 +17,8 @@ Namespace Services
                     ' Example: "C:\Apps\V1\PCDLRN.exe" gives install path "C:\Apps\V1" and name
                     ' "V1". Replace is case-sensitive, so other casing keeps the file name.
                     Dim pathFromVersion As String = If(ver.VersionFullPath, String.Empty).Replace("\PCDLRN.exe", String.Empty)
-                    Dim lastFolder As String() = pathFromVersion.Split("\"c)
-                    Dim folder As String = If(lastFolder.Length > 0, lastFolder(lastFolder.Length - 1), String.Empty)
+                    Dim folders As String() = pathFromVersion.Split("\"c)
+                    Dim folder As String = If(folders.Length > 0, folders(folders.Length - 1), String.Empty)
                     PCDMIS_Version(i).strInstPath = pathFromVersion
                     PCDMIS_Version(i).strVersionName = folder
                     PCDMIS_Version(i).strVersionNumber = ver.VersionNumber
