@@ -27,14 +27,14 @@ Public NotInheritable Class ProbeFileDetector
             ' mode, a later master probe overwrites an earlier one until a slave probe is also
             ' found.
             If commandCurrent.IsLoadProbe AndAlso commandCurrent.MasterArm Then
-                result.MasterArmProbeFile = DirectCast(commandCurrent.LoadProbeCommand, PCDLRN.LoadProbe).FileName
+                result.MasterArmProbeFile = commandCurrent.LoadProbeCommand.FileName
                 If Not dualArmMode Then
                     Exit For
                 End If
             End If
 
             If commandCurrent.IsLoadProbe AndAlso commandCurrent.SlaveArm Then
-                result.SlaveArmProbeFile = DirectCast(commandCurrent.LoadProbeCommand, PCDLRN.LoadProbe).FileName
+                result.SlaveArmProbeFile = commandCurrent.LoadProbeCommand.FileName
             End If
 
             ' In VB, comparing Nothing with "" treats Nothing as empty, so an unset property
