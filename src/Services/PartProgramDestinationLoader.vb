@@ -400,7 +400,7 @@ Namespace Services
                 If iCnt = 1 Then CmdIter.ID = CMDs1.Item(1).ID
                 If CmdIter.Type = PCDLRN.OBTYPE.PCD_LOAD_PROBE_COMMAND Then
                     ' The template's probe is switched to the arm-1 tactile file; the laser probe
-                    ' file is added only after the pasted block, at 446.
+                    ' file is added only after the pasted block.
                     CmdIter.LoadProbeCommand.FileName = ProbeFileNameArm1_Tactile
                 End If
                 If CmdIter.Type = PCDLRN.OBTYPE.PCD_TIP_COMMAND Then
@@ -425,7 +425,7 @@ Namespace Services
             End If
 
             ' Selection and copy work on PCDPP1's edit window, so the source program is made
-            ' active first. PCDPP2 is reactivated before the paste at 424.
+            ' active first. PCDPP2 is reactivated before the paste.
             PCDApp.ActivePartProgram = PCDPP1
 
             Cmd1 = CMDs1.Item(3)
@@ -448,13 +448,13 @@ Namespace Services
             ExpandAllCollapsedGroups(True)
             ReportProgress(20, "Selecting source commands up to CONV_START...")
             Dim srcTotal As Long = CMDs1.Count
-            ' Index 3 is the start here, in ExpandAllCollapsedGroups and in the restore loop at
-            ' 432, so the first two commands are never selected or touched.
+            ' Index 3 is the start here, in ExpandAllCollapsedGroups and in the restore loop,
+            ' so the first two commands are never selected or touched.
             For i = 3 To CMDs1.Count
                 CmdIter = CMDs1.Item(i)
                 CMDs1.SetCurrentCommand(CmdIter)
                 ' Each alignment's to-memory value is saved in order, and the source is set to NO
-                ' before copying. Only the pasted copy gets the saved values back at 436; the
+                ' before copying. Only the pasted copy gets the saved values back; the
                 ' source commands keep NO.
                 If CmdIter.Type = PCDLRN.OBTYPE.PCD_ALIGNMENT Then
                     InVal = CmdIter.GetText(PCDLRN.ENUM_FIELD_TYPES.PCD_FIELD_TO_MEMORY)
