@@ -20,17 +20,17 @@ Public NotInheritable Class PartProgramTipDetector
             Dim commandCurrent As PCDLRN.Command = commands.Item(index)
             If commandCurrent IsNot Nothing Then
                 If commandCurrent.Type = CType(60, PCDLRN.OBTYPE) Then
-                    Dim myValueC As String = commandCurrent.GetText(CType(2, PCDLRN.ENUM_FIELD_TYPES), 0)
+                    Dim activeTip As String = commandCurrent.GetText(CType(2, PCDLRN.ENUM_FIELD_TYPES), 0)
                     ' CAxisPresent is overwritten by every matching command, so it reflects the
                     ' last one. PortableConversion is only ever set, never cleared, once any value
                     ' contains "TIP".
-                    If InStr(myValueC, "C") Then
+                    If InStr(activeTip, "C") Then
                         result.CAxisPresent = True
                     Else
                         result.CAxisPresent = False
                     End If
 
-                    If InStr(myValueC, "TIP") Then
+                    If InStr(activeTip, "TIP") Then
                         result.PortableConversion = True
                     End If
                 End If
