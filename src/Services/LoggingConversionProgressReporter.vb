@@ -59,7 +59,7 @@ Namespace Services
                 _lastLoggedTicks = nowTicks
                 If status IsNot Nothing Then _lastStatus = status
                 Log.Information("Conversion progress: {Percent}% | {ProgressText} | Status={StatusText} | Elapsed={ElapsedText} | Remaining={EstimatedText}",
-                    If(percent >= 0, CType(percent, Object), CType("--", Object)),
+                    If(percent >= 0, CType(percent, Object), "--"),
                     If(value.ProgressText, String.Empty),
                     If(status, String.Empty),
                     If(value.ElapsedText, String.Empty),
