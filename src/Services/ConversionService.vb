@@ -89,12 +89,12 @@ Partial Public NotInheritable Class ConversionService
                 '(GLOBALs: ScanName(), ScanCommand(),ScanCmdCounter())
 
                 CMDs2.InsertionPointAfter(CMDs2.LastCommand)
-                PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                 Cmd2 = CMDs2.LastCommand
                 Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                 Cmd2.CommentCommand.Comment = "**"
                 Cmd2.SetMasterArm()
-                PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                 Cmd2 = CMDs2.LastCommand
                 Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                 Cmd2.CommentCommand.Comment = "**"
@@ -102,7 +102,7 @@ Partial Public NotInheritable Class ConversionService
                 Await Task.Yield()
 
                 '****WRITING COMMENTS WITH INFORMATION OF THE SCANS***** COMMENTS LOCATED ON THE TOP OF THE OUTPUT PART PROGRAM
-                PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                 Cmd2 = CMDs2.LastCommand
                 Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                 Cmd2.CommentCommand.Comment = "Convert Scans to Scans + Surface points selected"
@@ -112,14 +112,14 @@ Partial Public NotInheritable Class ConversionService
                 If ThereAreScanCommands Then
                     If GlobalConversionType = 1 Then
                         'Convertirá todas los scans al principio del partprogram 2 (Caso general)
-                        PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2 = CMDs2.LastCommand
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "All the scans as scans are located on the top of the partprogram"
                         _diagnostics.RecordInfo("All the scans as scans are located on the top of the partprogram")
                         _diagnostics.RecordInfo("#")
                     ElseIf GlobalConversionType = 2 Then 'Mismo estructura partprogram 1
-                        PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2 = CMDs2.LastCommand
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "All the scans are located following the logic partprogram structure"
@@ -129,12 +129,12 @@ Partial Public NotInheritable Class ConversionService
                     End If
                     ' This acts on whichever comment was added last in the branch above.
                     Cmd2.SetMasterArm()
-                    PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                    PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                     Cmd2 = CMDs2.LastCommand
                     Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                     Cmd2.CommentCommand.Comment = "**"
                     Cmd2.SetMasterArm()
-                    PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                    PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                     Cmd2 = CMDs2.LastCommand
                     Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                     Cmd2.CommentCommand.Comment = "**"
@@ -150,19 +150,19 @@ Partial Public NotInheritable Class ConversionService
                         Await CasoPointCloud()
                         Await CreateAllTheScansAsScansOnTheTop()
                         For i = 1 To 3
-                            PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                            PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                             Cmd2 = CMDs2.LastCommand
                             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                             Cmd2.CommentCommand.Comment = "**"
                             Cmd2.SetMasterArm()
                         Next i
-                        PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2 = CMDs2.LastCommand
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "End of scans on the top of the partprogram "
                         Cmd2.SetMasterArm()
                         For i = 1 To 3
-                            PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                            PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                             Cmd2 = CMDs2.LastCommand
                             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                             Cmd2.CommentCommand.Comment = "**"
@@ -170,7 +170,7 @@ Partial Public NotInheritable Class ConversionService
                         Next i
                     End If
                 Else
-                    PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                    PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                     Cmd2 = CMDs2.LastCommand
                     Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                     Cmd2.CommentCommand.Comment = "No scans have been found in the source partprogram"
@@ -190,13 +190,13 @@ Partial Public NotInheritable Class ConversionService
             End If
 
 
-            PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+            PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "**"
             Cmd2.SetMasterArm()
 
-            PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+            PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
             Cmd2 = CMDs2.LastCommand
             Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
             Cmd2.CommentCommand.Comment = "**"
@@ -441,17 +441,17 @@ Partial Public NotInheritable Class ConversionService
                         Await Task.Yield()
                         ' The probe load is not transferred. It is replaced by a comment naming
                         ' the source probe file, framed by two separator comments.
-                        PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2 = CMDs2.LastCommand
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "**"
 
-                        PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Await Task.Yield()
                         Cmd2 = CMDs2.LastCommand
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "LOADPROBE COMMAND Ignored. Probe file name:  " & Cmd1.LoadProbeCommand.FileName
-                        PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2 = CMDs2.LastCommand
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "**"
@@ -922,28 +922,28 @@ Partial Public NotInheritable Class ConversionService
                         CMDs2.InsertionPointAfter(Cmd2)
                         ' Each comment is inserted after the previous one explicitly, so the five
                         ' lines stay together and in order.
-                        Cmd2 = PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        Cmd2 = PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "**"
                         Cmd2.ReDraw()
                         CMDs2.InsertionPointAfter(Cmd2)
-                        Cmd2 = PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        Cmd2 = PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "**"
                         Cmd2.ReDraw()
                         CMDs2.InsertionPointAfter(Cmd2)
-                        Cmd2 = PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        Cmd2 = PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Await Task.Yield()
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "COMMAND: " & Cmd1.ID & "   TYPE: " & CInt(Cmd1.Type) & "   " & Cmd1.TypeDescription & "   NOT SUPPORTED.  "
                         Cmd2.ReDraw()
                         CMDs2.InsertionPointAfter(Cmd2)
-                        Cmd2 = PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        Cmd2 = PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "**"
                         Cmd2.ReDraw()
                         CMDs2.InsertionPointAfter(Cmd2)
-                        Cmd2 = PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+                        Cmd2 = PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
                         Cmd2.CommentCommand.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                         Cmd2.CommentCommand.Comment = "**"
                         Cmd2.ReDraw()

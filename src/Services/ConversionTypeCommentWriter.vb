@@ -41,7 +41,7 @@ Friend NotInheritable Class ConversionTypeCommentWriter
     End Function
 
     Private Shared Async Function AppendCommentAsync(text As String) As Task
-        PCDPP2.Commands.Add(CType(170, OBTYPE), True)
+        PCDPP2.Commands.Add(OBTYPE.PCD_COMMENT_COMMAND, True)
         ' The new comment is read back as the last command right after Add. Successive calls
         ' therefore each edit the line they just created, and the lines keep their call order.
         Cmd2 = PCDPP2.Commands.LastCommand

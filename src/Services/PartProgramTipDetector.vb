@@ -19,7 +19,7 @@ Public NotInheritable Class PartProgramTipDetector
         For index As Integer = 1 To commands.Count
             Dim commandCurrent As PCDLRN.Command = commands.Item(index)
             If commandCurrent IsNot Nothing Then
-                If commandCurrent.Type = CType(60, PCDLRN.OBTYPE) Then
+                If commandCurrent.Type = PCDLRN.OBTYPE.PCD_TIP_COMMAND Then
                     Dim activeTip As String = commandCurrent.GetText(CType(2, PCDLRN.ENUM_FIELD_TYPES), 0)
                     ' CAxisPresent is overwritten by every matching command, so it reflects the
                     ' last one. PortableConversion is only ever set, never cleared, once any value

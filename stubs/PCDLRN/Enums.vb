@@ -17,7 +17,7 @@ Namespace PCDLRN
         PCD_TIP_COMMAND = 60
         ' Load probe: ConversionService Case 61 reads LoadProbeCommand.FileName.
         PCD_LOAD_PROBE_COMMAND = 61
-        ' Comment: CType(170, OBTYPE) is added and filled through CommentCommand everywhere.
+        ' Comment: type 170 is added and filled through CommentCommand everywhere.
         PCD_COMMENT_COMMAND = 170
         otComment = 170
         PCDCOMMENT = 170
